@@ -165,7 +165,7 @@ Partial Friend Class BendingSettingsForm
                     calloutItems.Add(curbars(1))
                 End If
 
-                subUpdateCalloutTextboxes_AgainstFromblock(BarlistCombo, mainitem(False))
+                subUpdateCalloutTextboxes_AgainstFromblock(BarlistCombo, mainitem.BarListName(False))
             End If
 
             Dim attDBs As List(Of AcDb.ObjectId) = curblk.GetAtts(StringTable.GetString158(), Nothing)

@@ -2,7 +2,7 @@ Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.Geometry
 Imports App.Resources
 Imports Callbacks
-Imports PELREDEX_AutoCAD
+Imports JTBW_AutoCAD
 Imports CyriRa.Commons
 Imports Toolbox.Commons4
 Namespace RalleVia
@@ -236,7 +236,8 @@ Public Class BeamDetailing
         For k = 0 To rebar_positons.Count - 1
             Dim Point1 As Point3d = rebar_positons(k)(0)
             Dim Point2 As Point3d = rebar_positons(k)(1)
-            If Not rebar_positons(k).IsCUT = 3 Then
+            ' An entry that already carries its side flag (three elements) is not compared again.
+            If Not rebar_positons(k).Length = 3 Then
                 For k2 = 0 To rebar_positons.Count - 1
                     If k <> k2 Then
                         Dim qwpoint1 As Point3d = rebar_positons(k2)(0)

@@ -1,7 +1,7 @@
 Imports Autodesk.AutoCAD.Colors
 Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.Geometry
-Imports PELREDEX_AutoCAD
+Imports JTBW_AutoCAD
 Imports CyriRa.Commons
 Imports App.Resources
 

@@ -1,4 +1,4 @@
-Imports PELREDEX_AutoCAD
+Imports JTBW_AutoCAD
 Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.Geometry
 Imports CyriRa.Commons

@@ -1,6 +1,6 @@
 Imports Autodesk.AutoCAD.DatabaseServices
 Imports CyriRa.Commons
-Imports PELREDEX_AutoCAD
+Imports JTBW_AutoCAD
 Imports App.Resources
 
 Namespace RalleVia
