@@ -254,7 +254,6 @@ Public Module Commons
     Public Sub UpdateBlocks()
         Using tr As Transaction = Commons1.NewTrans(Nothing)
             Dim drawing As New AcadDrawing(Commons1.ThisDatabase(), tr)
-            Dim space As New AcadBlock(drawing.CurSpace(OpenMode.ForRead), drawing)
             Dim names As New List(Of String)
             For Each id As ObjectId In CType(tr.GetObject(drawing.Database.BlockTableId, OpenMode.ForRead), BlockTable)
                 names.Add(CType(tr.GetObject(id, OpenMode.ForRead), BlockTableRecord).Name)
@@ -262,7 +261,7 @@ Public Module Commons
             Dim updated As Integer
             For Each name As String In names
                 If IO.File.Exists(ConvertToFullPath(name)) Then
-                    space.LoadDefinition(ConvertToFullPath(name), True)
+                    drawing.LoadDefinition(ConvertToFullPath(name), True)
                     updated += 1
                 End If
             Next

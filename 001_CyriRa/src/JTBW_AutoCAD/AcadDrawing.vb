@@ -21,6 +21,20 @@ Public Class AcadDrawing
     Public Function Layers(ByVal mode As OpenMode) As LayerTable
         Return CType(Transaction.GetObject(Database.LayerTableId, mode), LayerTable)
     End Function
+
+    ''' <summary>
+    ''' The definition of the block kept in the file, named by the file name without its extension.
+    ''' The drawing's own definition is used when it has one, unless redefine asks for the file's.
+    ''' </summary>
+    Friend Function LoadDefinition(ByVal blockFile As String, ByVal redefine As Boolean) As ObjectId
+        Dim name As String = IO.Path.GetFileNameWithoutExtension(blockFile)
+        Dim table As BlockTable = CType(Transaction.GetObject(Database.BlockTableId, OpenMode.ForRead), BlockTable)
+        If table.Has(name) AndAlso Not redefine Then Return table(name)
+        Using source As New Database(False, True)
+            source.ReadDwgFile(blockFile, IO.FileShare.Read, True, "")
+            Return Database.Insert(name, source, True)
+        End Using
+    End Function
 End Class
 
 ''' <summary>
@@ -48,26 +62,12 @@ Public Class AcadBlock
     End Sub
 
     ''' <summary>
-    ''' The block is named by the file name without its extension. The drawing's own definition is
-    ''' used when it has one, unless redefine asks for the one in the file.
-    ''' </summary>
-    Friend Function LoadDefinition(ByVal blockFile As String, ByVal redefine As Boolean) As ObjectId
-        Dim name As String = IO.Path.GetFileNameWithoutExtension(blockFile)
-        Dim table As BlockTable = CType(Drawing.Transaction.GetObject(Drawing.Database.BlockTableId, OpenMode.ForRead), BlockTable)
-        If table.Has(name) AndAlso Not redefine Then Return table(name)
-        Using source As New Database(False, True)
-            source.ReadDwgFile(blockFile, IO.FileShare.Read, True, "")
-            Return Drawing.Database.Insert(name, source, True)
-        End Using
-    End Function
-
-    ''' <summary>
     ''' Inserts the block of the file at the point, with uniform scale and rotation in radians. Its
     ''' attribute definitions become attributes holding their default texts. The reference is
     ''' returned open for write, or downgraded to read when mode asks for it.
     ''' </summary>
     Public Function InsertBlock(ByVal blockFile As String, ByVal position As Point3d, ByVal scale As Double, ByVal rotation As Double, ByVal mode As OpenMode, ByVal redefine As Boolean) As BlockReference
-        Dim definitionId As ObjectId = LoadDefinition(blockFile, redefine)
+        Dim definitionId As ObjectId = Drawing.LoadDefinition(blockFile, redefine)
         Dim blockRef As New BlockReference(position, definitionId)
         blockRef.ScaleFactors = New Scale3d(scale)
         blockRef.Rotation = rotation
