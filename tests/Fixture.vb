@@ -16,6 +16,16 @@ Friend Module Fixture
     Friend ReadOnly SupportFolder As String = Path.GetDirectoryName(BinFolder)
 
     ''' <summary>
+    ''' A drawing with one rebar callout, handle 20 at scale 2, whose bar line holds 3#5.
+    ''' </summary>
+    Friend ReadOnly CalloutDrawing As String() = {
+        "BLOCK|CALLOUT",
+        "ATTDEF|S154|1|0,0|2.5", "ATTDEF|S155||0,-4|2.5", "ATTDEF|S156||0,-8|2.5", "ATTDEF|S158||0,-12|2.5", "ATTDEF|S158||0,-16|2.5",
+        "ENDBLOCK",
+        "INSERT|20|0|256|CALLOUT|0,0|2|0",
+        "ATTRIB|21|S154|1", "ATTRIB|22|S155|old", "ATTRIB|23|S156|list", "ATTRIB|24|S158|3#5", "ATTRIB|25|S158|"}
+
+    ''' <summary>
     ''' Makes the drawing the active document, clears the answer queues and the held messages, and
     ''' sets imperial units with the default symbols.
     ''' </summary>

@@ -39,10 +39,7 @@ Public Class HostTests
         Directory.CreateDirectory(shapes)
         Try
             File.WriteAllText(bendingTable, "TYPE, S16" & vbLf & "S33, x" & vbLf)
-            File.WriteAllLines(Path.Combine(folder, "drawing.txt"), {
-                "BLOCK|CALLOUT", "ATTDEF|S154|1|0,0|2.5", "ATTDEF|S155||0,-4|2.5", "ATTDEF|S156||0,-8|2.5", "ATTDEF|S158||0,-12|2.5",
-                "ATTDEF|S158||0,-16|2.5", "ENDBLOCK", "INSERT|20|0|256|CALLOUT|0,0|1|0",
-                "ATTRIB|21|S154|1", "ATTRIB|22|S155|old", "ATTRIB|23|S156|list", "ATTRIB|24|S158|3#5", "ATTRIB|25|S158|"})
+            File.WriteAllLines(Path.Combine(folder, "drawing.txt"), CalloutDrawing)
             File.WriteAllLines(Path.Combine(folder, "script.txt"), {"JTBW_BENDINGSETTINGS", "select 20", "click OkButton"})
             Dim first As String = RunHost(folder)
             Dim written As String = File.ReadAllText(Path.Combine(folder, "out.txt"))

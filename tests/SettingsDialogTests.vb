@@ -100,12 +100,7 @@ Public Class SettingsDialogTests
     ''' </summary>
     <Fact>
     Public Sub BendingCommandLoadsPickedCalloutsAndOkWritesThemBack()
-        Dim db As Database = OpenDrawing(
-            "BLOCK|CALLOUT",
-            "ATTDEF|S154|1|0,0|2.5", "ATTDEF|S155||0,-4|2.5", "ATTDEF|S156||0,-8|2.5", "ATTDEF|S158||0,-12|2.5", "ATTDEF|S158||0,-16|2.5",
-            "ENDBLOCK",
-            "INSERT|20|0|256|CALLOUT|0,0|2|0",
-            "ATTRIB|21|S154|1", "ATTRIB|22|S155|old", "ATTRIB|23|S156|list", "ATTRIB|24|S158|3#5", "ATTRIB|25|S158|")
+        Dim db As Database = OpenDrawing(CalloutDrawing)
         RebarItem.BendingTable = New RTable("TYPE, S16" & vbLf & "S33, x", False)
         Dim shapes As String = Path.Combine(SupportFolder, StringTable.GetString141())
         Dim existed As Boolean = Directory.Exists(shapes)
