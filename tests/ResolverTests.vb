@@ -35,10 +35,10 @@ Public Class ResolverTests
         If folder = BinFolder Then Created.Add(target)
     End Sub
 
-    Private Function Resolve(Optional baseName As String = "Shared") As Reflection.Assembly
+    Private Function Resolve(Optional baseName As String = "Shared", Optional details As String = "Version=1.0.0.0") As Reflection.Assembly
         Dim resolver As Type = GetType(CyriRa.LoadSharedDlls).Assembly.GetType("Dialogs.AssemblyResolver")
         CallPrivate(resolver, "RegisterResolver", Nothing, Nothing)
-        Return CallPrivate(resolver, "MyResolveEventHandler", Nothing, New ResolveEventArgs(baseName & StringTable.GetString4() & "Version=1.0.0.0"))
+        Return CallPrivate(resolver, "MyResolveEventHandler", Nothing, New ResolveEventArgs(baseName & If(details Is Nothing, "", StringTable.GetString4() & details)))
     End Function
 
     <Fact>
@@ -48,6 +48,8 @@ Public Class ResolverTests
         CyriRa.LoadSharedDlls.ExtraFolders.Add(Folder1)
         Assert.Equal("LicenceStub", Resolve().GetName.Name)
         Assert.Null(Resolve("Missing"))
+        ' A simple name, with no separator and nothing after it, is looked up whole.
+        Assert.Equal("LicenceStub", Resolve(details:=Nothing).GetName.Name)
     End Sub
 
     <Fact>

@@ -95,12 +95,10 @@ Public Class SettingsDialogTests
     End Sub
 
     ''' <summary>
-    ''' The bending dialog's command: the picked callout is loaded, and OK writes it back. The
-    ''' dialog lists the shape pictures of the support folder, so that folder must exist.
+    ''' Runs the bending dialog's command on every callout of the drawing, pressing OK. The dialog
+    ''' lists the shape pictures of the support folder, so that folder must exist.
     ''' </summary>
-    <Fact>
-    Public Sub BendingCommandLoadsPickedCalloutsAndOkWritesThemBack()
-        Dim db As Database = OpenDrawing(CalloutDrawing)
+    Private Shared Sub RunBendingCommand(ParamArray moreAnswers As String())
         RebarItem.BendingTable = New RTable("TYPE, S16" & vbLf & "S33, x", False)
         Dim shapes As String = Path.Combine(SupportFolder, StringTable.GetString141())
         Dim existed As Boolean = Directory.Exists(shapes)
@@ -108,12 +106,41 @@ Public Class SettingsDialogTests
         Try
             Editor.Answers.Enqueue("all")
             Application.DialogAnswers.Enqueue("click OkButton")
+            For Each answer As String In moreAnswers
+                Application.DialogAnswers.Enqueue(answer)
+            Next
             md_Commands.cmdBENDING_SETTINGS()
-            Assert.Equal("3#5", Dialogs.BendingSettingsForm.Callout1Text)
-            Assert.Equal(2.0, Dialogs.BendingSettingsForm.LastScale)
-            Assert.Equal(StringTable.GetString15(), Attributes(db, "20")("S155"))
         Finally
             If Not existed Then Directory.Delete(shapes)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' The bending dialog's command: the picked callout is loaded, and OK writes it back.
+    ''' </summary>
+    <Fact>
+    Public Sub BendingCommandLoadsPickedCalloutsAndOkWritesThemBack()
+        Dim db As Database = OpenDrawing(CalloutDrawing)
+        RunBendingCommand()
+        Assert.Equal("3#5", Dialogs.BendingSettingsForm.Callout1Text)
+        Assert.Equal(2.0, Dialogs.BendingSettingsForm.LastScale)
+        Assert.Equal(StringTable.GetString15(), Attributes(db, "20")("S155"))
+    End Sub
+
+    ''' <summary>
+    ''' Two callouts whose first callout differs, each with one callout attribute: OK leaves that
+    ''' attribute alone and still writes both callouts back.
+    ''' </summary>
+    <Fact>
+    Public Sub OkWithVaryingCallout1AndOneCalloutAttributeWritesBack()
+        Dim lines As New List(Of String)(CalloutDrawing)
+        lines.Insert(6, "ATTDEF|S273||0,-20|2.5")
+        lines.AddRange({"ATTRIB|26|S273|A", "INSERT|30|0|256|CALLOUT|100,0|2|0", "ATTRIB|31|S154|1", "ATTRIB|32|S155|old",
+                        "ATTRIB|33|S156|list", "ATTRIB|34|S158|4#5", "ATTRIB|35|S158|", "ATTRIB|36|S273|B"})
+        Dim db As Database = OpenDrawing(lines.ToArray)
+        ' Should OK fail, this closes the dialog that it leaves open.
+        RunBendingCommand("close")
+        Assert.Equal({StringTable.GetString15(), "A"}, {Attributes(db, "20")("S155"), Attributes(db, "20")("S273")})
+        Assert.Equal({StringTable.GetString15(), "B"}, {Attributes(db, "30")("S155"), Attributes(db, "30")("S273")})
     End Sub
 End Class

@@ -61,8 +61,8 @@ Module AssemblyResolver
         Dim strTempAssmbPath As String = ""
 
         ' Keeps only the text before the separator of the full display name, so version, culture
-        ' and key are ignored when matching files.
-        Dim AssemblyName As String = args.Name.Substring(0, args.Name.IndexOf(Localization.StringTable.GetString4()))
+        ' and key are ignored when matching files. A simple name without the separator is kept whole.
+        Dim AssemblyName As String = args.Name.Split({Localization.StringTable.GetString4()}, StringSplitOptions.None)(0)
 
         'some quick checks...
         If AssemblyName.EndsWith(Localization.StringTable.GetString5()) Then
@@ -74,8 +74,8 @@ Module AssemblyResolver
         End If
 
         'big question: where is the assembly? Let's search... We have a list of possible locations where it just might be.
-        'it might be next to the dll which is running us (probably is, in deployment)
-        Dim executingAssemblyPath As String = Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly.Location)
+        'it might be next to the stored assembly, by default the dll which is running us (probably is, in deployment)
+        Dim executingAssemblyPath As String = Path.GetDirectoryName(storedAssembly.Location)
 
         'it might be in the common ApplicationData
         Dim applicationDataCommon = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)

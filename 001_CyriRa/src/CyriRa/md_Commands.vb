@@ -75,9 +75,10 @@ Public Class md_Commands
             For Each id As ObjectId In result.Value.GetObjectIds
                 blocks.Add(New AcadBlockReference(tr.GetObject(id, OpenMode.ForRead), drawing))
             Next
-            Dim form As New Dialogs.BendingSettingsForm
-            form.ApplyBlocks(blocks, drawing)
-            If ThisApplication.ShowModalDialog(form) = DialogResult.OK Then tr.Commit()
+            Using form As New Dialogs.BendingSettingsForm
+                form.ApplyBlocks(blocks, drawing)
+                If ThisApplication.ShowModalDialog(form) = DialogResult.OK Then tr.Commit()
+            End Using
         End Using
     End Sub
 End Class

@@ -93,8 +93,12 @@ Partial Friend Class BendingSettingsForm
         SC9 = Nothing
         Dim bendShapeName As String
         For Each Filename As String In imageFiles
-            ' Image.FromFile keeps the file locked while the image is alive.
-            Dim nm As Image = Image.FromFile(Filename)
+            ' The menu gets a copy, so the file is not kept locked; the copy goes with the form.
+            Dim nm As Image
+            Using picture As Image = Image.FromFile(Filename)
+                nm = New Bitmap(picture)
+            End Using
+            AddHandler Disposed, Sub() nm.Dispose()
             bendShapeName = IO.Path.GetFileNameWithoutExtension(Filename)
 
             ' The first matching pattern wins. Listed names go to the top level and other matches
@@ -678,12 +682,12 @@ Partial Friend Class BendingSettingsForm
                 Commons.A(blkRef, scale)
             End If
             ' Callout 1 goes into the first attribute. Callout 2 goes into the second only when
-            ' callout 1 varies, which needs at least two ids.
+            ' callout 1 varies and the block has a second id.
             Dim attIds As List(Of AcDb.ObjectId) = blkRef.GetAtts(StringTable.GetString273(), Nothing)
             If attIds.Count > 0 Then
                 If Not IsVaries(Callout1Combo) Then
                     CType(acadDwg.Transaction.GetObject(attIds(0), AcDb.OpenMode.ForWrite), AcDb.AttributeReference).TextString = Callout1Combo.Text
-                ElseIf Not IsVaries(Callout2Combo) Then
+                ElseIf Not IsVaries(Callout2Combo) AndAlso attIds.Count > 1 Then
                     CType(acadDwg.Transaction.GetObject(attIds(1), AcDb.OpenMode.ForWrite), AcDb.AttributeReference).TextString = Callout2Combo.Text
                 End If
             End If
