@@ -138,6 +138,19 @@ Public Class BeamRulesTests
     End Sub
 
     <Fact>
+    Public Sub DefinedAnchorOnTheBarLevelTakesTheNearerEnd()
+        Dim nearEnd As infoAnchor = Bare(Of infoAnchor)()
+        nearEnd.Position = New Point3d(990, 0, 0)
+        Dim otherLevel As infoAnchor = Bare(Of infoAnchor)()
+        otherLevel.Position = New Point3d(10, 300, 0)
+        Dim bar As BeamRebar = GroupBar(0, 1000)
+        bar.FindSupportPoints(New List(Of Point3d), New List(Of infoAnchor) From {nearEnd, otherLevel})
+        Assert.Equal({HookKind.None, HookKind.Anchor}, {bar.StartHookType, bar.EndHookType})
+        Assert.Equal({Nothing, nearEnd}, {bar.StartAnchor, bar.EndAnchor})
+        Assert.Equal(990.0, bar.EndPoint.X)
+    End Sub
+
+    <Fact>
     Public Sub OutlineIsReadIntoSectionsWithTheirHeights()
         ' A step down at X=1000, and a pier face at X=1000.005 that merges into that section.
         Dim detailing As BeamDetailing = Bare(Of BeamDetailing)()
@@ -176,5 +189,24 @@ Public Class BeamRulesTests
         Dim tieXs As IEnumerable(Of Double) = AcadStub.HostDrawing.ToText(db).Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).
             Where(Function(line) line.StartsWith("LINE|")).Select(Function(line) Double.Parse(line.Split("|"c)(4).Split(","c)(0), Globalization.CultureInfo.InvariantCulture))
         Assert.Equal({0.0, 10, 20, 30, 100, 110, 120, 130, 140, 150, 160, 170, 180, 190, 197.5}, tieXs)
+    End Sub
+
+    <Fact>
+    Public Sub DrawnTieRunKeepsTheMetricSymbolOfItsTie()
+        Dim db As Database = OpenDrawing()
+        Dim tie As BeamTie = Bare(Of BeamTie)()
+        tie.LeftSection = New BeamSection With {.StartX = 0, .RightTop = 500}
+        tie.RightSection = New BeamSection With {.StartX = 1000, .LeftTop = 500, .RightTop = 500}
+        Dim sectionInfo As infoSection = Bare(Of infoSection)()
+        SetPrivate(tie, "SectionInfo", sectionInfo)
+        Dim tieInfo As infoTie = Bare(Of infoTie)()
+        tieInfo.Diameter = 12 : tieInfo.IsMetric = True : tieInfo.Spacing = 100 : tieInfo.Mark = "X"
+        SetPrivate(tie, "TieInfo", tieInfo)
+        BeamCallout.cm.Clear()
+        Using tr As Transaction = db.TransactionManager.StartTransaction()
+            tie.DrawThis(New JTBW_AutoCAD.AcadDrawing(db, tr))
+        End Using
+        BeamTie.TieShapeNAError = False
+        Assert.Contains("N12", CStr(GetPrivate(BeamCallout.cm.Single, "NoteText")))
     End Sub
 End Class

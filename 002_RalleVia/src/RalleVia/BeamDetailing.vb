@@ -710,7 +710,7 @@ Public Class BeamDetailing
             Try
                 rebarz.DrawThis(Me.iDwg, Nothing)
             Catch ex As Exception
-
+                MessageBoxShow(ex.Message)
             End Try
         Next
 

@@ -322,15 +322,13 @@ Public Class BeamRebar
                             StartPoint = anch.Position
                             StartX = StartPoint.X
                         Else
-                            Me.StartHookType = HookKind.Anchor
-                            StartAnchor = anch
+                            Me.EndHookType = HookKind.Anchor
+                            EndAnchor = anch
                             EndPoint = anch.Position
                             endX = EndPoint.X
                         End If
                     End If
                 End If
-                Me.EndHookType = HookKind.Anchor
-                EndAnchor = anch
             Next
 
         End If

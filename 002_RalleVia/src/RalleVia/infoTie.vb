@@ -66,7 +66,10 @@ Public Class infoTie
 
   Public Function Clone() As infoTie
     Dim ret = New infoTie
+    ret.StartX = Me.StartX
+    ret.endX = Me.endX
     ret.Sequence = Me.Sequence
+    ret.IsMetric = Me.IsMetric
     ret.Diameter = Me.Diameter
     ret.Mark = Me.Mark
     ret.Spacing = Me.Spacing

@@ -108,7 +108,12 @@ Public Class md_Commands
                         ' it. With 4 callouts, the first goes 12 then 25, since CInt rounds 12.5
                         ' to even.
                         Oldbar.Running(LazyStringTable.GetString108(), CInt((iCurrentItem - 0.5) / iTotalItems * 100))
-                        Process_Beam(oID, DetailSpiralBars)
+                        ' An error outside Process_Beam's own Try is reported, and the next beam follows.
+                        Try
+                            Process_Beam(oID, DetailSpiralBars)
+                        Catch ex As System.Exception
+                            ThisEditor.WriteMessage(LazyStringTable.GetString109() & Err.Description & LazyStringTable.GetString110())
+                        End Try
                         Oldbar.Running(LazyStringTable.GetString108(), CInt(iCurrentItem / iTotalItems * 100))
                         ' Cancel is checked only between beams, so the current beam always
                         ' finishes. The bar is closed after the loop in both cases.
