@@ -5,7 +5,7 @@ Imports App.Resources
 
 Namespace RalleVia
 Public Class BeamRebar
-    Inherits x_forConfuserEx1
+    Inherits BeamItem
 
     Friend Enum HookKind
         None = 0

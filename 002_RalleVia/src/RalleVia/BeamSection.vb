@@ -1,6 +1,6 @@
 Namespace RalleVia
     Public Class BeamSection
-        Inherits x_forConfuserEx1
+        Inherits BeamItem
         Friend LeftTop As Double
         Friend LeftBottom As Double
         Friend RightTop As Double

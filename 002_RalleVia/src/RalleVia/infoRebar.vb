@@ -6,7 +6,7 @@ Imports App.Resources
 
 Namespace RalleVia
 Public Class infoRebar
-    Inherits x_forConfuserEx1
+    Inherits BeamItem
     Friend BarCount As Integer
     Friend IsMetric As Boolean
     Friend Diameter As Double

@@ -5,7 +5,7 @@ Imports App.Resources
 
 Namespace RalleVia
 Public Class infoSection
-    Inherits x_forConfuserEx1
+    Inherits BeamItem
     Friend Height As Double
 
     Friend StartOffset As Double = 2

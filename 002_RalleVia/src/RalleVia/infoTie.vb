@@ -7,7 +7,7 @@ Imports CyriRa
 
 Namespace RalleVia
 Public Class infoTie
- Inherits x_forConfuserEx1
+ Inherits BeamItem
 
   Friend Sequence As Integer
   Friend IsMetric As Boolean

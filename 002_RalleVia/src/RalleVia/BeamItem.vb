@@ -3,7 +3,7 @@ Namespace RalleVia
     ''' Start and end coordinates sit in plain backing fields with no range checks. All four
     ''' properties are Overridable, so a derived class may change how they are stored or read.
     ''' </summary>
-    Public MustInherit Class x_forConfuserEx1
+    Public MustInherit Class BeamItem
         Private startXValue As Double
         Private endXValue As Double
         Private startYValue As Double
