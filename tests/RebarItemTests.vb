@@ -15,7 +15,7 @@ Public Class RebarItemTests
 
     Public Sub New()
         OpenDrawing()
-        md_Commands.jg = False
+        md_Commands.MatchOldMarks = False
         ' Every tested type lists every dimension, so that each formula reads all of them.
         Dim types As String() = {28, 33, 34, 35, 40, 41, 42, 43, 45, 46, 48, 49, 50, 51, 52, 56, 63, 64, 67, 69, 70, 71, 74, 75, 76, 77, 79, 80, 81, 82, 89, 90, 91, 93, 96, 97, 98, 99}.Select(Function(n) "S" & n).ToArray
         RebarItem.BendingTable = New RTable("TYPE, " & String.Join(", ", Keys) & vbLf & String.Join(vbLf, types.Select(Function(t) t & String.Concat(Enumerable.Repeat(", x", Keys.Length)))), False)
@@ -23,8 +23,8 @@ Public Class RebarItemTests
         RebarItem.MetricHookTable = Table(Columns("SIZE", 151, 24, 152) & vbLf & "16, 254, 76.2, 203.2")
         RebarItem.ImperialStirrupTable = Table(Columns("SIZE", 152, 153) & vbLf & "4, 4, 5")
         RebarItem.MetricStirrupTable = Table(Columns("SIZE", 152, 153) & vbLf & "10, 101.6, 127")
-        md_Commands.ji = New RTable("DIA, WEIGHT" & vbLf & "5, 1.043" & vbLf & StringTable.GetString90() & ", 4", False)
-        md_Commands.jj = New RTable("DIA, WEIGHT" & vbLf & "16, 1.58", False)
+        md_Commands.ImperialWeightTable = New RTable("DIA, WEIGHT" & vbLf & "5, 1.043" & vbLf & StringTable.GetString90() & ", 4", False)
+        md_Commands.MetricWeightTable = New RTable("DIA, WEIGHT" & vbLf & "16, 1.58", False)
     End Sub
 
     Private Shared Function Columns(first As String, ParamArray numbers As Integer()) As String
@@ -142,7 +142,7 @@ Public Class RebarItemTests
         Assert.Contains(StringTable.GetString149() & "6", output)
         Commons.Settings_Imperial = False
         Assert.Equal(1.043 * 1.4881627296587925, Bar("S28", "b=100", 5, False).Weight, 6)
-        md_Commands.ji = Nothing
+        md_Commands.ImperialWeightTable = Nothing
         Assert.Equal(0.0, Bar("S28", "b=100", 5, False).Weight)
     End Sub
 
@@ -158,7 +158,7 @@ Public Class RebarItemTests
         Assert.True(Bar("S28", "b=100").matches(Bar("S28", "b=101.5")))
         Dim other As RebarItem = Bar("S28", "b=100")
         other.oldMark = "7"
-        md_Commands.jg = True
+        md_Commands.MatchOldMarks = True
         Assert.False(Bar("S28", "b=100").matches(other))
     End Sub
 

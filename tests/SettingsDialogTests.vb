@@ -25,14 +25,14 @@ Public Class SettingsDialogTests
         form.RebarSymbolMBox.Text = "M"
         form.TableTitleBox.Text = "SCHEDULE"
         form.MaxLengthBox.Text = "40'"
-        md_Commands.ji = New RTable("DIA, W" & vbLf & "5, 1", False)
-        RebarItem.ImperialHookTable = md_Commands.ji
+        md_Commands.ImperialWeightTable = New RTable("DIA, W" & vbLf & "5, 1", False)
+        RebarItem.ImperialHookTable = md_Commands.ImperialWeightTable
         CallPrivate(form, "cmdOK_Click", form.OkButton, EventArgs.Empty)
         Assert.Equal(DialogResult.OK, form.DialogResult)
         Assert.Equal({"@", "M", "SCHEDULE"}, {Commons.Settings_RebarSymbolI, Commons.Settings_RebarSymbolM, Commons.Settings_RebarTableTitle})
         Assert.True(Commons.Settings_Imperial)
         Assert.Equal(480.0, Commons.MaxLength)
-        Assert.Null(md_Commands.ji)
+        Assert.Null(md_Commands.ImperialWeightTable)
         Assert.Null(RebarItem.ImperialHookTable)
     End Sub
 
@@ -71,7 +71,7 @@ Public Class SettingsDialogTests
         Dim file As String = Path.GetTempFileName()
         Try
             IO.File.WriteAllText(file, "DIA,WEIGHT" & vbLf & "5,1.043" & vbLf)
-            md_Commands.ji = New RTable(file, True)
+            md_Commands.ImperialWeightTable = New RTable(file, True)
             Application.DialogAnswers.Enqueue("click OkButton")
             CallPrivate(New frmSettings, "cmdEditWeightTable_Click", Nothing, EventArgs.Empty)
             Assert.Equal({"DIA, WEIGHT", "5, 1.043"}, IO.File.ReadAllLines(file))

@@ -117,7 +117,7 @@ Public Module Commons
     ''' <summary>
     ''' Reads a length typed in the drawing's unit system; text that is no length gives 0.
     ''' </summary>
-    Public Function A(ByVal text As String) As Double
+    Public Function Text2Length(ByVal text As String) As Double
         Try
             Return ValX(text, Not Settings_Imperial)
         Catch ex As Exception
@@ -213,7 +213,7 @@ Public Module Commons
     ''' <summary>
     ''' Sets the block's uniform scale, keeping a mirrored axis mirrored.
     ''' </summary>
-    Public Sub A(ByVal blockRef As AcadBlockReference, ByVal scale As Double)
+    Public Sub SetBlockScale(ByVal blockRef As AcadBlockReference, ByVal scale As Double)
         Dim factors As Scale3d = blockRef.BlockReference.ScaleFactors
         blockRef.BlockReference.UpgradeOpen()
         blockRef.BlockReference.ScaleFactors = New Scale3d(scale * Math.Sign(factors.X), scale * Math.Sign(factors.Y), scale * Math.Sign(factors.Z))

@@ -858,21 +858,21 @@ Namespace CyriRa
 
             Dim tableFile As String = StringTable.GetString143()
 
-            md_Commands.A(StringTable.GetString141(), tableFile, ImperialHookTable, StringTable.GetString144())
+            md_Commands.LoadTable(StringTable.GetString141(), tableFile, ImperialHookTable, StringTable.GetString144())
 
             tableFile = StringTable.GetString145()
 
-            md_Commands.A(StringTable.GetString141(), tableFile, MetricHookTable, StringTable.GetString144())
+            md_Commands.LoadTable(StringTable.GetString141(), tableFile, MetricHookTable, StringTable.GetString144())
         End Sub
         Friend Shared Sub LoadStirrupTables()
 
             Dim tableFile As String = StringTable.GetString146()
 
-            md_Commands.A(StringTable.GetString141(), tableFile, ImperialStirrupTable, StringTable.GetString147())
+            md_Commands.LoadTable(StringTable.GetString141(), tableFile, ImperialStirrupTable, StringTable.GetString147())
 
             tableFile = StringTable.GetString148()
 
-            md_Commands.A(StringTable.GetString141(), tableFile, MetricStirrupTable, StringTable.GetString147())
+            md_Commands.LoadTable(StringTable.GetString141(), tableFile, MetricStirrupTable, StringTable.GetString147())
         End Sub
 
         ''' <summary>
@@ -885,9 +885,9 @@ Namespace CyriRa
             Dim result As Double
             Dim table As RTable
             If diameterInMetric Then
-                table = md_Commands.jj
+                table = md_Commands.MetricWeightTable
             Else
-                table = md_Commands.ji
+                table = md_Commands.ImperialWeightTable
             End If
             Try
                 result = CDbl(table.LookUpAt(diameter.ToString, 1))
@@ -1111,13 +1111,13 @@ Namespace CyriRa
         ''' may differ by up to 0.1 in imperial mode and 2 otherwise. For the GetString28 type only
         ''' the total length counts. Otherwise both items need the same number of dimensions, and
         ''' each dimension needs a counterpart with the same key within tolerance. When
-        ''' md_Commands.jg is set, oldMark must also be equal.
+        ''' md_Commands.MatchOldMarks is set, oldMark must also be equal.
         ''' </summary>
         Public Function matches(rebar2 As RebarItem) As Boolean
             If diameter = rebar2.diameter AndAlso diameterInMetric = rebar2.diameterInMetric AndAlso
                 Commons.EqualX(tlength, rebar2.tlength, CDbl(IIf(My.Settings.Imperial, 0.1, 2))) AndAlso bendingtype = rebar2.bendingtype Then
                 If bendingtype = StringTable.GetString28() Then
-                    If md_Commands.jg Then
+                    If md_Commands.MatchOldMarks Then
                         Return oldMark = rebar2.oldMark
                     End If
                     Return True
@@ -1135,7 +1135,7 @@ Namespace CyriRa
                             Return False
                         End If
                     Next
-                    If md_Commands.jg Then
+                    If md_Commands.MatchOldMarks Then
                         Return oldMark = rebar2.oldMark
                     End If
                     Return True
@@ -1210,7 +1210,7 @@ Namespace CyriRa
             ' Old marks are assigned by position: the n-th callout gets the n-th entry of the
             ' split mark text, unless its own tag already carries a mark. markIndex advances for
             ' every item so positions stay aligned, and a missing entry is ignored.
-            If rebars.Count <> 0 AndAlso md_Commands.jg Then
+            If rebars.Count <> 0 AndAlso md_Commands.MatchOldMarks Then
                 Try
                     oldMarks = abref.GetAttString(StringTable.GetString157()).Split(";"c)
                     For Each rebar In rebars
@@ -1435,7 +1435,7 @@ Namespace CyriRa
                     Else
                         keyValue = entry.Split("="c)
                         If keyValue.Length = 2 Then
-                            pair = New KeyValuePair(Of String, Double)(keyValue(0).Trim, Commons.A(keyValue(1)))
+                            pair = New KeyValuePair(Of String, Double)(keyValue(0).Trim, Commons.Text2Length(keyValue(1)))
                             bendings.Add(pair)
                         End If
                     End If

@@ -46,8 +46,8 @@ Public Class frmSettings
         ' The cached tables are cleared after the unit choice is saved, and each edit handler
         ' reloads its table before use.
         Settings_Imperial = ImperialRadio.Checked
-        md_Commands.ji = Nothing
-        md_Commands.jj = Nothing
+        md_Commands.ImperialWeightTable = Nothing
+        md_Commands.MetricWeightTable = Nothing
         RebarItem.ImperialHookTable = Nothing
         RebarItem.ImperialStirrupTable = Nothing
         RebarItem.MetricHookTable = Nothing
@@ -59,7 +59,7 @@ Public Class frmSettings
         My.Settings.ShowT0Mark = ShowT0CheckBox.Checked
 
         ' A value of zero or less keeps the previously saved maximum length.
-        Dim tt As Double = A(MaxLengthBox.Text)
+        Dim tt As Double = Text2Length(MaxLengthBox.Text)
         If tt > 0 Then
             My.Settings.MaxLength = tt
         End If
@@ -145,12 +145,12 @@ Public Class frmSettings
     End Sub
 
     Private Sub cmdEditWeightTable_Click(sender As Object, e As EventArgs) Handles WeightTableButton.Click
-        md_Commands.a()
+        md_Commands.LoadWeightTables()
 
         If MetricRadio.Checked Then
-            EditRTable(md_Commands.jj, StringTable.GetString15())
+            EditRTable(md_Commands.MetricWeightTable, StringTable.GetString15())
         Else
-            EditRTable(md_Commands.ji, StringTable.GetString15())
+            EditRTable(md_Commands.ImperialWeightTable, StringTable.GetString15())
         End If
     End Sub
 
@@ -174,7 +174,7 @@ Public Class frmSettings
 
         ' Convert WT Table Max Length
 
-        Dim tmpVal As Double = A(MaxLengthBox.Text)
+        Dim tmpVal As Double = Text2Length(MaxLengthBox.Text)
 
         ' This uses the saved unit, not the radio. For example, with the saved unit imperial, 480
         ' becomes 12192 (480 × 25.4).
@@ -202,7 +202,7 @@ Public Class frmSettings
 
     Private Sub txMaxLength_Validated(sender As Object, e As EventArgs) Handles MaxLengthBox.Validated
 
-        Dim dblValue As Double = A(MaxLengthBox.Text)
+        Dim dblValue As Double = Text2Length(MaxLengthBox.Text)
 
         ' A value of zero or less restores the saved length, and anything else is reformatted.
         If dblValue <= 0 Then

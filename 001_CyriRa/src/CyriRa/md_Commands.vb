@@ -12,21 +12,21 @@ Namespace CyriRa
 ''' </summary>
 Public Class md_Commands
     ''' <summary>
-    ''' Weight per length by diameter: imperial bars in ji, metric bars in jj.
+    ''' Weight per length by diameter, of imperial and of metric bars.
     ''' </summary>
-    Public Shared ji As RTable
-    Public Shared jj As RTable
+    Public Shared ImperialWeightTable As RTable
+    Public Shared MetricWeightTable As RTable
     ''' <summary>
     ''' When True, bars only match when their old marks are equal too.
     ''' </summary>
-    Public Shared jg As Boolean
+    Public Shared MatchOldMarks As Boolean
 
     ''' <summary>
     ''' Loads both weight tables from the support folder.
     ''' </summary>
-    Public Shared Sub a()
-        A(StringTable.GetString141(), "WeightImperial.txt", ji, "Weight")
-        A(StringTable.GetString141(), "WeightMetric.txt", jj, "Weight")
+    Public Shared Sub LoadWeightTables()
+        LoadTable(StringTable.GetString141(), "WeightImperial.txt", ImperialWeightTable, "Weight")
+        LoadTable(StringTable.GetString141(), "WeightMetric.txt", MetricWeightTable, "Weight")
     End Sub
 
     ''' <summary>
@@ -34,7 +34,7 @@ Public Class md_Commands
     ''' already loaded is kept. A missing file is reported and leaves the table Nothing. key becomes
     ''' the table's title.
     ''' </summary>
-    Public Shared Sub A(ByVal folder As String, ByVal file As String, ByRef table As RTable, ByVal key As String)
+    Public Shared Sub LoadTable(ByVal folder As String, ByVal file As String, ByRef table As RTable, ByVal key As String)
         If table IsNot Nothing Then Return
         Dim path As String = IO.Path.Combine(IO.Path.GetDirectoryName(My.Application.Info.DirectoryPath), folder, file)
         If Not IO.File.Exists(path) Then
@@ -48,7 +48,7 @@ Public Class md_Commands
     ''' <summary>
     ''' Orders bending shape names by their leading number, then by name.
     ''' </summary>
-    Public Shared Function A(ByVal first As String, ByVal second As String) As Integer
+    Public Shared Function CompareShapeNames(ByVal first As String, ByVal second As String) As Integer
         Dim byNumber As Integer = Val(first).CompareTo(Val(second))
         If byNumber <> 0 Then Return byNumber
         Return String.Compare(first, second, StringComparison.OrdinalIgnoreCase)

@@ -84,7 +84,7 @@ Partial Friend Class BendingSettingsForm
         imageFiles.Sort(Function(a, b)
                             a = IO.Path.GetFileNameWithoutExtension(a)
                             b = IO.Path.GetFileNameWithoutExtension(b)
-                            Return md_Commands.A(a, b)
+                            Return md_Commands.CompareShapeNames(a, b)
                         End Function)
 
         Dim SC9, MN9, mark As ToolStripMenuItem
@@ -379,24 +379,24 @@ Partial Friend Class BendingSettingsForm
     ''' </summary>
     Private Function BuildRebarItem() As RebarItem
         buildingRebar = True
-        Dim dimA As Double = Commons.A(ComboA.Text)
-        Dim dimB As Double = Commons.A(ComboB.Text)
-        Dim dimC As Double = Commons.A(ComboC.Text)
-        Dim dimD As Double = Commons.A(ComboD.Text)
-        Dim dimE As Double = Commons.A(ComboE.Text)
-        Dim dimF As Double = Commons.A(ComboF.Text)
-        Dim dimG As Double = Commons.A(ComboG.Text)
-        Dim dimH As Double = Commons.A(ComboH.Text)
+        Dim dimA As Double = Commons.Text2Length(ComboA.Text)
+        Dim dimB As Double = Commons.Text2Length(ComboB.Text)
+        Dim dimC As Double = Commons.Text2Length(ComboC.Text)
+        Dim dimD As Double = Commons.Text2Length(ComboD.Text)
+        Dim dimE As Double = Commons.Text2Length(ComboE.Text)
+        Dim dimF As Double = Commons.Text2Length(ComboF.Text)
+        Dim dimG As Double = Commons.Text2Length(ComboG.Text)
+        Dim dimH As Double = Commons.Text2Length(ComboH.Text)
         Dim dimJ, dimK As Double
         If BendingTypeLabel.Text = StringTable.GetString82() Then
             dimJ = Val(ComboJ.Text)
             dimK = Val(ComboK.Text)
         Else
-            dimJ = Commons.A(ComboJ.Text)
-            dimK = Commons.A(ComboK.Text)
+            dimJ = Commons.Text2Length(ComboJ.Text)
+            dimK = Commons.Text2Length(ComboK.Text)
         End If
-        Dim dimO As Double = Commons.A(ComboO.Text)
-        Dim dimR As Double = Commons.A(ComboR.Text)
+        Dim dimO As Double = Commons.Text2Length(ComboO.Text)
+        Dim dimR As Double = Commons.Text2Length(ComboR.Text)
         Dim bendType As String = BendingTypeLabel.Text
         Dim size1, size2 As Double
         Dim callout1 As String = Callout1Combo.Text.ToUpper
@@ -679,7 +679,7 @@ Partial Friend Class BendingSettingsForm
                 blkRef.GetAtts(StringTable.GetString154(), MultiplierCombo.Text)
             End If
             If scale <> 0 Then
-                Commons.A(blkRef, scale)
+                Commons.SetBlockScale(blkRef, scale)
             End If
             ' Callout 1 goes into the first attribute. Callout 2 goes into the second only when
             ' callout 1 varies and the block has a second id.
