@@ -177,12 +177,12 @@ Public Class BeamRulesTests
         Dim sectionInfo As infoSection = Bare(Of infoSection)()
         sectionInfo.StartOffset = 40 : sectionInfo.EndOffset = 40
         SetPrivate(tie, "SectionInfo", sectionInfo)
-        BeamCallout.cm.Clear()
+        BeamCallout.Collected.Clear()
         Using tr As Transaction = db.TransactionManager.StartTransaction()
             Dim drawing As New JTBW_AutoCAD.AcadDrawing(db, tr)
             SetPrivate(tie, "TieBlock", New JTBW_AutoCAD.AcadBlock(drawing.CurSpace(OpenMode.ForWrite), drawing))
             tie.pDrawThis(0, 30, 10, 12, "#4", "bend")
-            Assert.Equal(2, BeamCallout.cm.Single.cx.Count)
+            Assert.Equal(2, BeamCallout.Collected.Single.LeaderPoints.Count)
             tie.pDrawThis(100, 195, 10, 12, "#4", "bend", Additional:=True)
             tr.Commit()
         End Using
@@ -202,11 +202,11 @@ Public Class BeamRulesTests
         Dim tieInfo As infoTie = Bare(Of infoTie)()
         tieInfo.Diameter = 12 : tieInfo.IsMetric = True : tieInfo.Spacing = 100 : tieInfo.Mark = "X"
         SetPrivate(tie, "TieInfo", tieInfo)
-        BeamCallout.cm.Clear()
+        BeamCallout.Collected.Clear()
         Using tr As Transaction = db.TransactionManager.StartTransaction()
             tie.DrawThis(New JTBW_AutoCAD.AcadDrawing(db, tr))
         End Using
         BeamTie.TieShapeNAError = False
-        Assert.Contains("N12", CStr(GetPrivate(BeamCallout.cm.Single, "NoteText")))
+        Assert.Contains("N12", CStr(GetPrivate(BeamCallout.Collected.Single, "NoteText")))
     End Sub
 End Class

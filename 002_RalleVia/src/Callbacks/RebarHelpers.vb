@@ -89,17 +89,17 @@ Module RebarHelpers
 
     Public Sub InsertCallout(noteText As String, scheduleText As String, drawing As JTBW_AutoCAD.AcadDrawing, fromPoint As Point2d, toPoint As Point2d, above As Boolean, Optional offset As Double = Double.NaN, Optional extraNote As String = "", Optional toRight As Boolean = False)
         ' NaN stands for "not given" because the default has to be a constant.
-        If Double.IsNaN(offset) Then offset = RalleVia.BeamCallout.cp
+        If Double.IsNaN(offset) Then offset = RalleVia.BeamCallout.CalloutOffset
 
         Dim anchorPoint As Point3d
         ' Anchor sits 40% of the way from fromPoint to toPoint in X, at fromPoint's Y: from X=0 to
         ' X=1000 gives X=400.
         anchorPoint = New Point3d(fromPoint.X * 0.6 + toPoint.X * 0.4, fromPoint.Y, 0)
         Dim insertPoint As Point3d
-        ' With zero offset the callout stays level, half of cp to the side; otherwise it moves 12
-        ' scaled units sideways and offset up or down.
+        ' With zero offset the callout stays level, half of CalloutOffset to the side; otherwise it
+        ' moves 12 scaled units sideways and offset up or down.
         If offset = 0 Then
-            insertPoint = New Point3d(anchorPoint.X + IIf(toRight, 1, -1) * RalleVia.BeamCallout.cp * 0.5, anchorPoint.Y, 0)
+            insertPoint = New Point3d(anchorPoint.X + IIf(toRight, 1, -1) * RalleVia.BeamCallout.CalloutOffset * 0.5, anchorPoint.Y, 0)
         Else
             insertPoint = New Point3d(anchorPoint.X + IIf(toRight, 12, -12) * RalleVia.md_Commands.CalloutScale, anchorPoint.Y + IIf(above, offset, -offset), 0)
         End If

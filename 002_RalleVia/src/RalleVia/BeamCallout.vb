@@ -11,19 +11,19 @@ Public Class BeamCallout
     ''' <summary>
     ''' The callout's distance from the point it marks.
     ''' </summary>
-    Friend Shared cp As Double = 12
+    Friend Shared CalloutOffset As Double = 12
     ''' <summary>
     ''' The width of the drawn bar lines.
     ''' </summary>
-    Friend Shared b As Double = 0.5
+    Friend Shared LineWidth As Double = 0.5
     ''' <summary>
     ''' The size that text heights and bar insets derive from.
     ''' </summary>
-    Friend Shared C As Double = 12.5
+    Friend Shared BaseSize As Double = 12.5
     ''' <summary>
     ''' The callouts collected and not yet drawn.
     ''' </summary>
-    Friend Shared cm As New List(Of BeamCallout)
+    Friend Shared Collected As New List(Of BeamCallout)
     ''' <summary>
     ''' The middle of the beam in X: callouts of tie groups right of it point to the right.
     ''' </summary>
@@ -31,7 +31,7 @@ Public Class BeamCallout
     ''' <summary>
     ''' The scale of the beam callout, which the sizes above follow.
     ''' </summary>
-    Friend Shared BeamWidth As Double = 1
+    Friend Shared CalloutScale As Double = 1
     Friend Shared Drawing As AcadDrawing
     Private Shared LayerId As ObjectId
     Friend Const LayerName As String = "BEAM CALLOUTS"
@@ -47,19 +47,19 @@ Public Class BeamCallout
     ''' <summary>
     ''' Set for the callout of a tie group at a beam end.
     ''' </summary>
-    Friend cq As Boolean
+    Friend AtBeamEnd As Boolean
     ''' <summary>
     ''' Further points that the callout's leader reaches, one line to each.
     ''' </summary>
-    Friend cx As New List(Of Point3d)
+    Friend LeaderPoints As New List(Of Point3d)
 
     ''' <summary>
     ''' Sets the sizes for the current scale.
     ''' </summary>
     Friend Shared Sub InitializeCallout()
-        cp = 12 * BeamWidth
-        b = 0.5 * BeamWidth
-        C = 12.5 * BeamWidth
+        CalloutOffset = 12 * CalloutScale
+        LineWidth = 0.5 * CalloutScale
+        BaseSize = 12.5 * CalloutScale
     End Sub
 
     ''' <summary>
@@ -87,7 +87,7 @@ Public Class BeamCallout
                                       ByVal fromPt As Point2d, ByVal toPt As Point2d, ByVal above As Boolean, ByVal toRight As Boolean, ByVal offset As Double) As BeamCallout
         Dim callout As New BeamCallout With {.NoteText = noteText, .ExtraNote = extraNote, .ScheduleText = scheduleText,
             .FromPoint = fromPt, .ToPoint = toPt, .Above = above, .ToRight = toRight, .Offset = offset}
-        cm.Add(callout)
+        Collected.Add(callout)
         Return callout
     End Function
 
@@ -100,17 +100,17 @@ Public Class BeamCallout
         Dim previousLayer As ObjectId = Drawing.Database.Clayer
         Drawing.Database.Clayer = LayerId
         Dim space As New AcadBlock(Drawing.CurSpace(OpenMode.ForRead), Drawing)
-        For Each callout As BeamCallout In cm
+        For Each callout As BeamCallout In Collected
             With callout
-                Dim toRight As Boolean = .ToRight Or (.cq And .FromPoint.X > CalloutsX)
+                Dim toRight As Boolean = .ToRight Or (.AtBeamEnd And .FromPoint.X > CalloutsX)
                 Callbacks.RebarHelpers.InsertCallout(.NoteText, .ScheduleText, Drawing, .FromPoint, .ToPoint, .Above, .Offset, .ExtraNote, toRight)
                 Dim anchor As New Point3d(.FromPoint.X * 0.6 + .ToPoint.X * 0.4, .FromPoint.Y, 0)
-                For Each point As Point3d In .cx
+                For Each point As Point3d In .LeaderPoints
                     space.AddLine(anchor, point)
                 Next
             End With
         Next
-        cm.Clear()
+        Collected.Clear()
         Drawing.Database.Clayer = previousLayer
     End Sub
 End Class

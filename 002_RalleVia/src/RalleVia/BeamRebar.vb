@@ -670,10 +670,10 @@ Public Class BeamRebar
                 DrwgPtG = Tag1_PtB2d
             End If
             cLineDwg = New Polyline(4)
-            cLineDwg.AddVertexAt(0, DrwgPtF, 0, BeamCallout.b, BeamCallout.b)
-            cLineDwg.AddVertexAt(1, mDwgPt2dA, 0, BeamCallout.b, BeamCallout.b)
-            cLineDwg.AddVertexAt(2, Tag1_PtB2d, 0, BeamCallout.b, BeamCallout.b)
-            cLineDwg.AddVertexAt(3, DrwgPtG, 0, BeamCallout.b, BeamCallout.b)
+            cLineDwg.AddVertexAt(0, DrwgPtF, 0, BeamCallout.LineWidth, BeamCallout.LineWidth)
+            cLineDwg.AddVertexAt(1, mDwgPt2dA, 0, BeamCallout.LineWidth, BeamCallout.LineWidth)
+            cLineDwg.AddVertexAt(2, Tag1_PtB2d, 0, BeamCallout.LineWidth, BeamCallout.LineWidth)
+            cLineDwg.AddVertexAt(3, DrwgPtG, 0, BeamCallout.LineWidth, BeamCallout.LineWidth)
 
             cLineDwg.Layer = LazyStringTable.GetString29()
 
@@ -685,7 +685,7 @@ Public Class BeamRebar
         Dim Tag1_Length As Double = mDwgPt2dA.GetDistanceTo(Tag1_PtB2d) + Me.GetLengthEndsPrev() + Me.GetLengthEndsNext()
 
         Dim Tag1_Details As New DBText
-        Tag1_Details.Height = BeamCallout.C / 5
+        Tag1_Details.Height = BeamCallout.BaseSize / 5
         ' Placed 60/40 along the bar and 1.5 text heights off the bar, on the beam side.
         Dim Tag1_alignmentPt As Point3d = _
             New Point3d(0.6 * Me.StartPoint.X + 0.4 * Me.EndPoint.X, _
@@ -864,7 +864,7 @@ Public Class BeamRebar
         Dim offsetStart As Double
         If Not FlagIsGroup Then
             ' The inset is at least C/3, and at least the section offset.
-            offsetStart = BeamCallout.C / 3
+            offsetStart = BeamCallout.BaseSize / 3
             Dim sectionUpDn As Double = IIf(IsAbove, LocationSec.StartOffset, LocationSec.EndOffset)
             If offsetStart < sectionUpDn Then offsetStart = sectionUpDn
         End If
@@ -896,7 +896,7 @@ Public Class BeamRebar
         Dim Tag1_PtB2d As New Point2d(DrwgPt.X * 0.2 + DrwgPtB.X * 0.8, DrwgPt.Y)
 
         If FlagIsGroup Then
-            Dim horizontal As Double = BeamCallout.cp
+            Dim horizontal As Double = BeamCallout.CalloutOffset
             Dim yoffset As Double
             Dim yoffset_limit As Double
             Detailing.FindSurfaceY(Tag1_PtA2d.X * 0.5 + Tag1_PtB2d.X * 0.5, yoffset, yoffset_limit)
@@ -937,10 +937,10 @@ Public Class BeamRebar
         End If
 
         Dim rebarPolyline As New Polyline(4)
-        rebarPolyline.AddVertexAt(0, pt1, 0, BeamCallout.b, BeamCallout.b)
-        rebarPolyline.AddVertexAt(1, DrwgPt, 0, BeamCallout.b, BeamCallout.b)
-        rebarPolyline.AddVertexAt(2, DrwgPtB, 0, BeamCallout.b, BeamCallout.b)
-        rebarPolyline.AddVertexAt(3, pt2, 0, BeamCallout.b, BeamCallout.b)
+        rebarPolyline.AddVertexAt(0, pt1, 0, BeamCallout.LineWidth, BeamCallout.LineWidth)
+        rebarPolyline.AddVertexAt(1, DrwgPt, 0, BeamCallout.LineWidth, BeamCallout.LineWidth)
+        rebarPolyline.AddVertexAt(2, DrwgPtB, 0, BeamCallout.LineWidth, BeamCallout.LineWidth)
+        rebarPolyline.AddVertexAt(3, pt2, 0, BeamCallout.LineWidth, BeamCallout.LineWidth)
 
         rebarPolyline.Layer = LazyStringTable.GetString30()
         mDwg.CurSpace(OpenMode.ForRead).AppendEntity(rebarPolyline)

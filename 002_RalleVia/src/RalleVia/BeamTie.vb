@@ -226,13 +226,13 @@ Public Class BeamTie
                 Me.pDrawThis(FromX, ToX, TieInfo.Length, TieInfo.LeftDiameter, LeftDiaText, Lastdimension,
                              Horz:=IIf(LeftSection.LeftHeight = 0, True, False))
 
-                BeamCallout.cm.Last().cq = True
+                BeamCallout.Collected.Last().AtBeamEnd = True
                 Exit Sub
             Else
                 Dim LeftDiaText As String = TieInfo.Group.ToString + LazyStringTable.GetString22() + TieInfo.leftDiameterText + LazyStringTable.GetString46() + TieInfo.Length.ToString + I
                 Me.pDrawThis(FromX, ToX, TieInfo.Length, TieInfo.LeftDiameter, LeftDiaText, Lastdimension,
                             Horz:=IIf(LeftSection.LeftHeight = 0, True, False))
-                BeamCallout.cm.Last().cq = True
+                BeamCallout.Collected.Last().AtBeamEnd = True
             End If
         Else
             ' Without a left group, a single tie is drawn here. Later steps count it as already
@@ -261,12 +261,12 @@ Public Class BeamTie
                 ' units right of ToX.
                 ToEndItem = ToX + 2
                 Me.pDrawThis(FromEndItem, ToEndItem, -TieInfo.Offset, TieInfo.RightDiameter.ToString, RightDiaText, Lastdimension, Horz:=IIf(RightSection.RightHeight = 0, True, False))
-                BeamCallout.cm.Last().cq = True
+                BeamCallout.Collected.Last().AtBeamEnd = True
                 Exit Sub
             Else
                 Dim RightDiaText As String = TieInfo.Index.ToString + LazyStringTable.GetString22() + TieInfo.rightDiameterText + LazyStringTable.GetString46() + TieInfo.Offset.ToString + I
                 Me.pDrawThis(FromEndItem, ToEndItem, -TieInfo.Offset, TieInfo.RightDiameter.ToString, RightDiaText, Lastdimension, Horz:=IIf(RightSection.RightHeight = 0, True, False))
-                BeamCallout.cm.Last().cq = True
+                BeamCallout.Collected.Last().AtBeamEnd = True
             End If
         Else
             ToEndItem = Me.EndX - BeyonPier2
@@ -417,7 +417,7 @@ Public Class BeamTie
                 End If
                 Dim P2D As New Autodesk.AutoCAD.Geometry.Point2d(midPt.X, midPt.Y)
                 Dim crntcallout As BeamCallout = BeamCallout.NewCallout(callout, CalloutWithText, bendingText, LazyStringTable.GetString52(), P2D,
-                                                       P2D, AlternateCallout And Not My.Settings.AllTieCBottom, False, (Y0 - Y1) * 0.3 + BeamCallout.cp)
+                                                       P2D, AlternateCallout And Not My.Settings.AllTieCBottom, False, (Y0 - Y1) * 0.3 + BeamCallout.CalloutOffset)
                 AlternateCallout = Not AlternateCallout
                 ' Outer leader points are dropped in up to three pairs. For example, 12 points
                 ' become 10 and then 8.
@@ -433,7 +433,7 @@ Public Class BeamTie
                         End If
                     End If
                 End If
-                crntcallout.cx = pts
+                crntcallout.LeaderPoints = pts
             End If
         End If
 

@@ -150,8 +150,8 @@ Public Class md_Commands
             End If
 
             If CalloutScale <= 0 Then CalloutScale = 1
-            ' Set after the fallback, so BeamWidth is never zero or negative.
-            BeamCallout.BeamWidth = CalloutScale
+            ' Set after the fallback, so BeamCallout.CalloutScale is never zero or negative.
+            BeamCallout.CalloutScale = CalloutScale
 
             Dim ptStart As Point3d = New Point3d(ptBeamCallout.X + Dx, ptBeamCallout.Y - Dy, ptBeamCallout.Z)
 
