@@ -163,9 +163,9 @@ Public Class BeamTie
             BeyonPier1 = -Me.LeftPier.Width / 2 + Me.LeftPier.RightExtent
             ' The left pier's start values are kept in LeftDiameter, IsLeftMetric, Length and
             ' Group. Length is used as the left group's step below.
-            TieInfo.LeftDiameter = Me.LeftPier.Spacing
-            TieInfo.IsLeftMetric = Me.LeftPier.Flipped
-            TieInfo.Length = Me.LeftPier.Diameter
+            TieInfo.LeftDiameter = Me.LeftPier.Diameter
+            TieInfo.IsLeftMetric = Me.LeftPier.IsMetric
+            TieInfo.Length = Me.LeftPier.Spacing
             TieInfo.Group = Me.LeftPier.BarCount
 
             ' When the pier extents sum to about zero and another tie follows, the start moves one
@@ -186,9 +186,9 @@ Public Class BeamTie
         Else
             ' The right pier's values are kept in RightDiameter, IsRightMetric, Offset and Index.
             ' Offset is the right group's step.
-            TieInfo.RightDiameter = Me.RightPier.Spacing
-            TieInfo.IsRightMetric = Me.RightPier.Flipped
-            TieInfo.Offset = Me.RightPier.Diameter
+            TieInfo.RightDiameter = Me.RightPier.Diameter
+            TieInfo.IsRightMetric = Me.RightPier.IsMetric
+            TieInfo.Offset = Me.RightPier.Spacing
             TieInfo.Index = Me.RightPier.BarCount
             BeyonPier2 = -Me.RightPier.Width / 2 + Me.RightPier.LeftExtent
         End If

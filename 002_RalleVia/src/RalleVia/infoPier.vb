@@ -12,10 +12,10 @@ Public Class infoPier
     Friend LeftExtent As Double
     Friend RightExtent As Double
     Friend BarCount As Integer       'Pier Starting Tie Quantity
+    Friend Diameter As Double        'Pier Starting Tie Diameter
     Friend Spacing As Double         'Pier Starting Tie Spacing
-    Friend Diameter As Double
 
-    Friend Flipped As Boolean
+    Friend IsMetric As Boolean
 
     Public Sub New(ByVal abref As AcadBlockReference)
         Me.Position = abref.BlockReference.Position
@@ -23,9 +23,7 @@ Public Class infoPier
         Me.Block = abref.BlockReference
 
         Dim starttie As String = abref.GetAttString(LazyStringTable.GetString54())
-        ' The values are filled in the same argument order as the bar text parse in infoRebar,
-        ' where the second slot is Diameter and the last is IsMetric.
-        Callbacks.RebarHelpers.ParseRebarText(starttie, Me.BarCount, Me.Spacing, Me.Diameter, Me.Flipped)
+        Callbacks.RebarHelpers.ParseRebarText(starttie, Me.BarCount, Me.Diameter, Me.Spacing, Me.IsMetric)
         ' A count of 0 only shows a message. BeamTie then skips this pier's tie group, since it
         ' needs a positive count.
         If Me.BarCount = 0 Then
