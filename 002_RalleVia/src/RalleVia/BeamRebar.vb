@@ -433,7 +433,7 @@ Public Class BeamRebar
 
         '@  Load the list of sections below the BeamRebar
         '@  If none is loaded ... ERROR
-        If md_Commands.DetailMode = False Then
+        If md_Commands.DraftMode = False Then
             If objXsec.Count = 0 Then
                 Err.Raise(2411, , LazyStringTable.GetString167())
                 Exit Sub

@@ -26,7 +26,7 @@ Namespace RalleVia
 ''' </summary>
 Public Class md_Commands
 
-    Friend Shared DetailMode As Boolean
+    Friend Shared DraftMode As Boolean
     Friend Shared CalloutScale As Double = 1
     ''' <summary>
     ''' Overwritten for each beam in Process_Beam, so while a beam is drafted this holds that beam's
@@ -40,11 +40,11 @@ Public Class md_Commands
     ''' </summary>
     Public Shared Function ValidCadVersion(ByVal maxversion As Double) As Boolean
         Dim reply As Boolean = False
-        Dim Temp As Object = Core.Application.GetSystemVariable(LazyStringTable.GetString103())
-        Dim numtemp As Double
-        If Not Temp Is Nothing Then
-            If Double.TryParse(Temp.ToString.Substring(0, 4), numtemp) Then
-                If numtemp <= maxversion Then reply = True
+        Dim version As Object = Core.Application.GetSystemVariable(LazyStringTable.GetString103())
+        Dim versionNumber As Double
+        If Not version Is Nothing Then
+            If Double.TryParse(version.ToString.Substring(0, 4), versionNumber) Then
+                If versionNumber <= maxversion Then reply = True
             End If
         End If
         Return reply
@@ -66,11 +66,11 @@ Public Class md_Commands
 
         'Show form
         Select Case ThisApplication.ShowModalDialog(New TieInsertDialog)
-            ' Cancel does nothing. Yes runs the Prosess_Details path and No runs the
-            ' Prosess_Details_Spiral path.
+            ' Cancel does nothing. Yes runs the ProcessDraft path and No runs the ProcessDetail
+            ' path.
             Case DialogResult.Cancel
-            Case DialogResult.Yes : DetailMode = True : ProcessBeams(True)
-            Case DialogResult.No : DetailMode = False : ProcessBeams(False)
+            Case DialogResult.Yes : DraftMode = True : ProcessBeams(True)
+            Case DialogResult.No : DraftMode = False : ProcessBeams(False)
         End Select
 
     End Sub
@@ -80,7 +80,7 @@ Public Class md_Commands
     ''' Process_Beam. The commit and MessageboxRelease sit outside the Try, so they still run after
     ''' an error has been reported.
     ''' </summary>
-    Friend Shared Sub ProcessBeams(ByVal DetailSpiralBars As Boolean)
+    Friend Shared Sub ProcessBeams(ByVal DraftRun As Boolean)
 
         Using tr As Transaction = NewTrans(Nothing)
             Dim oDrawing As AcadDrawing = New AcadDrawing(ThisDatabase, tr)
@@ -98,8 +98,8 @@ Public Class md_Commands
 
                 'Loop Through each Selected beam callout
                 If oResult.Status = PromptStatus.OK Then
-                    Dim Oldbar As ProgressionBarX = New ProgressionBarX(Nothing)
-                    ThisApplication.ShowModelessDialog(Oldbar.DisplayForm)
+                    Dim oProgress As ProgressionBarX = New ProgressionBarX(Nothing)
+                    ThisApplication.ShowModelessDialog(oProgress.DisplayForm)
                     Dim iTotalItems As Integer = oResult.Value.GetObjectIds.Count
                     Dim iCurrentItem As Integer
                     For Each oID As ObjectId In oResult.Value.GetObjectIds
@@ -107,18 +107,18 @@ Public Class md_Commands
                         ' The bar moves to the midpoint before the beam and to the full step after
                         ' it. With 4 callouts, the first goes 12 then 25, since CInt rounds 12.5
                         ' to even.
-                        Oldbar.Running(LazyStringTable.GetString108(), CInt((iCurrentItem - 0.5) / iTotalItems * 100))
+                        oProgress.Running(LazyStringTable.GetString108(), CInt((iCurrentItem - 0.5) / iTotalItems * 100))
                         ' An error outside Process_Beam's own Try is reported, and the next beam follows.
                         Try
-                            Process_Beam(oID, DetailSpiralBars)
+                            Process_Beam(oID, DraftRun)
                         Catch ex As System.Exception
                             ThisEditor.WriteMessage(LazyStringTable.GetString109() & Err.Description & LazyStringTable.GetString110())
                         End Try
-                        Oldbar.Running(LazyStringTable.GetString108(), CInt(iCurrentItem / iTotalItems * 100))
+                        oProgress.Running(LazyStringTable.GetString108(), CInt(iCurrentItem / iTotalItems * 100))
                         ' Cancel is checked only between beams, so the current beam always
                         ' finishes. The bar is closed after the loop in both cases.
-                        If Oldbar.CancelClicked Then Exit For
-                    Next : Oldbar.Close()
+                        If oProgress.CancelClicked Then Exit For
+                    Next : oProgress.Close()
                 End If
             Catch ex As System.Exception
                 ThisEditor.WriteMessage(LazyStringTable.GetString109() & Err.Description & LazyStringTable.GetString110())
@@ -128,7 +128,7 @@ Public Class md_Commands
         End Using
     End Sub
 
-    Private Shared Sub Process_Beam(ByVal beamID As ObjectId, ByVal DetailSpiralBars As Boolean)
+    Private Shared Sub Process_Beam(ByVal beamID As ObjectId, ByVal DraftRun As Boolean)
 
         Using tr As Transaction = NewTrans(Nothing)
             Dim oDrawing As AcadDrawing = New AcadDrawing(ThisDatabase, tr)
@@ -175,17 +175,17 @@ Public Class md_Commands
                     ' still commits, so the error text written to the callout is kept.
                     Using tr2 As Transaction = NewTrans(Nothing)
                         Dim oDrawing2 As AcadDrawing = New AcadDrawing(ThisDatabase, tr2)
-                        If DetailSpiralBars Then
-                            Prosess_Details(oResult.Value, ptBeamCallout, ptStart, oDrawing2)
+                        If DraftRun Then
+                            ProcessDraft(oResult.Value, ptBeamCallout, ptStart, oDrawing2)
                         Else
-                            Prosess_Details_Spiral(oResult.Value, ptBeamCallout, ptStart, oDrawing2)
+                            ProcessDetail(oResult.Value, ptBeamCallout, ptStart, oDrawing2)
                         End If
                         tr2.Commit()
                     End Using
                 Catch ex As System.Exception
                     ThisEditor.WriteMessage(LazyStringTable.GetString123() & Err.Description & LazyStringTable.GetString110())
                     MessageBoxShow(LazyStringTable.GetString124() & Err.Description)
-                    If DetailSpiralBars Then
+                    If DraftRun Then
                         ' The error goes into the same attribute tag set before drafting, chosen
                         ' by mode.
                         oBeamCallout.GetAtts(LazyStringTable.GetString113(), LazyStringTable.GetString125() & Err.Description & LazyStringTable.GetString110())
@@ -207,22 +207,22 @@ Public Class md_Commands
     Private Shared Sub GetInfo(ByVal oSS As SelectionSet, _
                                ByVal oAcadDrawing As AcadDrawing, _
                                ByRef oBounds As Polyline, _
-                               ByRef oMain As List(Of AcadBlockReference), _
-                               ByRef oStir As List(Of AcadBlockReference), _
-                               ByRef oSpiral As List(Of AcadBlockReference), _
-                               ByRef oMainEnd As List(Of AcadBlockReference), _
-                               ByRef oStirEnd As List(Of AcadBlockReference), _
-                               ByRef oSpiralEnd As List(Of AcadBlockReference), _
+                               ByRef oPiers As List(Of AcadBlockReference), _
+                               ByRef oTies As List(Of AcadBlockReference), _
+                               ByRef oRebars As List(Of AcadBlockReference), _
+                               ByRef oSections As List(Of AcadBlockReference), _
+                               ByRef oBreaks As List(Of AcadBlockReference), _
+                               ByRef oAnchors As List(Of AcadBlockReference), _
                                ByRef oLevels As List(Of Polyline), _
                                Optional ByVal EraseUnknowns As Boolean = True)
 
         oBounds = Nothing
-        oMain = New List(Of AcadBlockReference)
-        oStir = New List(Of AcadBlockReference)
-        oSpiral = New List(Of AcadBlockReference)
-        oMainEnd = New List(Of AcadBlockReference)
-        oStirEnd = New List(Of AcadBlockReference)
-        oSpiralEnd = New List(Of AcadBlockReference)
+        oPiers = New List(Of AcadBlockReference)
+        oTies = New List(Of AcadBlockReference)
+        oRebars = New List(Of AcadBlockReference)
+        oSections = New List(Of AcadBlockReference)
+        oBreaks = New List(Of AcadBlockReference)
+        oAnchors = New List(Of AcadBlockReference)
         oLevels = New List(Of Polyline)
 
         Dim oPline As Polyline
@@ -243,8 +243,8 @@ Public Class md_Commands
             ' polyline.
             If sLayer <> LazyStringTable.GetString126() AndAlso Not oLine Is Nothing AndAlso _
                (sLayer = LazyStringTable.GetString23() Or sLayer = LazyStringTable.GetString24() Or sLayer = LazyStringTable.GetString127()) Then
-                ' In detail mode, lines on layer 127 are erased rather than kept as levels.
-                If DetailMode Then
+                ' In draft mode, lines on layer 127 are erased rather than kept as levels.
+                If DraftMode Then
                     If sLayer = LazyStringTable.GetString23() Or sLayer = LazyStringTable.GetString24() Then
                         oPline = New Polyline(2)
                         oPline.AddVertexAt(0, New Point2d(oLine.StartPoint.X, oLine.StartPoint.Y), 0, 0, 0)
@@ -281,12 +281,12 @@ Public Class md_Commands
                     ' EffectiveName matches dynamic blocks by their definition name. The compared
                     ' names must be upper case.
                     Select Case oAcadBlref.EffectiveName.ToUpper
-                        Case LazyStringTable.GetString129() : oMain.Add(oAcadBlref)
-                        Case LazyStringTable.GetString130() : oSpiral.Add(oAcadBlref)
-                        Case LazyStringTable.GetString131() : oMainEnd.Add(oAcadBlref)
-                        Case LazyStringTable.GetString132() : oStir.Add(oAcadBlref)
-                        Case LazyStringTable.GetString133() : oStirEnd.Add(oAcadBlref)
-                        Case LazyStringTable.GetString134() : oSpiralEnd.Add(oAcadBlref)
+                        Case LazyStringTable.GetString129() : oPiers.Add(oAcadBlref)
+                        Case LazyStringTable.GetString130() : oRebars.Add(oAcadBlref)
+                        Case LazyStringTable.GetString131() : oSections.Add(oAcadBlref)
+                        Case LazyStringTable.GetString132() : oTies.Add(oAcadBlref)
+                        Case LazyStringTable.GetString133() : oBreaks.Add(oAcadBlref)
+                        Case LazyStringTable.GetString134() : oAnchors.Add(oAcadBlref)
                     End Select
                 Else
                     ' Only non-block entities reach here, and only on the path called with True.
@@ -301,34 +301,34 @@ Public Class md_Commands
         'Report to CAD
         ThisEditor.WriteMessage(LazyStringTable.GetString136())
         If Not oBounds Is Nothing Then ThisEditor.WriteMessage(LazyStringTable.GetString137())
-        ThisEditor.WriteMessage(LazyStringTable.GetString121() & oMain.Count.ToString & LazyStringTable.GetString138())
-        ThisEditor.WriteMessage(LazyStringTable.GetString121() & oStir.Count.ToString & LazyStringTable.GetString139())
-        ThisEditor.WriteMessage(LazyStringTable.GetString121() & oSpiral.Count.ToString & LazyStringTable.GetString140())
-        ThisEditor.WriteMessage(LazyStringTable.GetString121() & oMainEnd.Count.ToString & LazyStringTable.GetString141())
-        ThisEditor.WriteMessage(LazyStringTable.GetString121() & oStirEnd.Count.ToString & LazyStringTable.GetString142())
-        ThisEditor.WriteMessage(LazyStringTable.GetString121() & oSpiralEnd.Count.ToString & LazyStringTable.GetString143())
+        ThisEditor.WriteMessage(LazyStringTable.GetString121() & oPiers.Count.ToString & LazyStringTable.GetString138())
+        ThisEditor.WriteMessage(LazyStringTable.GetString121() & oTies.Count.ToString & LazyStringTable.GetString139())
+        ThisEditor.WriteMessage(LazyStringTable.GetString121() & oRebars.Count.ToString & LazyStringTable.GetString140())
+        ThisEditor.WriteMessage(LazyStringTable.GetString121() & oSections.Count.ToString & LazyStringTable.GetString141())
+        ThisEditor.WriteMessage(LazyStringTable.GetString121() & oBreaks.Count.ToString & LazyStringTable.GetString142())
+        ThisEditor.WriteMessage(LazyStringTable.GetString121() & oAnchors.Count.ToString & LazyStringTable.GetString143())
     End Sub
 
 
 
-    Private Shared Sub Prosess_Details(ByVal oSS As SelectionSet, _
+    Private Shared Sub ProcessDraft(ByVal oSS As SelectionSet, _
                                         ByVal ptInsert As Point3d, _
                                         ByVal ptCorner As Point3d, _
                                         ByVal oAcadDrawing As AcadDrawing)
 
         'Objects to be return to process
         Dim oBoundary As Polyline = Nothing
-        Dim oMain As List(Of AcadBlockReference) = New List(Of AcadBlockReference)
-        Dim oStir As List(Of AcadBlockReference) = New List(Of AcadBlockReference)
-        Dim oSpiral As List(Of AcadBlockReference) = New List(Of AcadBlockReference)
-        Dim oMainEnd As List(Of AcadBlockReference) = New List(Of AcadBlockReference)
-        Dim oStirEnd As List(Of AcadBlockReference) = New List(Of AcadBlockReference)
-        Dim oSpiralEnd As List(Of AcadBlockReference) = New List(Of AcadBlockReference)
+        Dim oPiers As List(Of AcadBlockReference) = New List(Of AcadBlockReference)
+        Dim oTies As List(Of AcadBlockReference) = New List(Of AcadBlockReference)
+        Dim oRebars As List(Of AcadBlockReference) = New List(Of AcadBlockReference)
+        Dim oSections As List(Of AcadBlockReference) = New List(Of AcadBlockReference)
+        Dim oBreaks As List(Of AcadBlockReference) = New List(Of AcadBlockReference)
+        Dim oAnchors As List(Of AcadBlockReference) = New List(Of AcadBlockReference)
         Dim oLevels As List(Of Polyline) = New List(Of Polyline)
 
 
         'Get info
-        GetInfo(oSS, oAcadDrawing, oBoundary, oMain, oStir, oSpiral, oMainEnd, oStirEnd, oSpiralEnd, oLevels, True)
+        GetInfo(oSS, oAcadDrawing, oBoundary, oPiers, oTies, oRebars, oSections, oBreaks, oAnchors, oLevels, True)
 
         'Set selection for debug
         ThisEditor.SetImpliedSelection(oSS.GetObjectIds)
@@ -341,8 +341,8 @@ Public Class md_Commands
             Exit Sub
         End If
 
-        Dim oDetailing As BeamDetailing = New BeamDetailing(oBoundary, oMain, oStir, oSpiral, oMainEnd, oStirEnd, oSpiralEnd, oLevels, oAcadDrawing)
-        ' Level polylines and end blocks are passed to BeamDetailing, so they are erased only
+        Dim oDetailing As BeamDetailing = New BeamDetailing(oBoundary, oPiers, oTies, oRebars, oSections, oBreaks, oAnchors, oLevels, oAcadDrawing)
+        ' Level polylines, breaks and anchors are passed to BeamDetailing, so they are erased only
         ' after drafting.
         oDetailing.DraftAll(oAcadDrawing)
         For Each oPline As Polyline In oLevels
@@ -357,34 +357,34 @@ Public Class md_Commands
             End If
         Next
 
-        For Each oRef As AcadBlockReference In oSpiralEnd
+        For Each oRef As AcadBlockReference In oAnchors
             oRef.BlockReference.UpgradeOpen()
             oRef.BlockReference.Erase()
         Next
-        For Each oRef As AcadBlockReference In oStirEnd
+        For Each oRef As AcadBlockReference In oBreaks
             oRef.BlockReference.UpgradeOpen()
             oRef.BlockReference.Erase()
         Next
     End Sub
 
 
-    Private Shared Sub Prosess_Details_Spiral(ByVal oSS As SelectionSet, _
+    Private Shared Sub ProcessDetail(ByVal oSS As SelectionSet, _
                                               ByVal ptInsert As Point3d, _
                                               ByVal ptCorner As Point3d, _
                                               ByVal oAcadDrawing As AcadDrawing)
 
         'Objects to be return to process
         Dim oBoundary As Polyline = Nothing
-        Dim oMain As List(Of AcadBlockReference) = New List(Of AcadBlockReference)
-        Dim oStir As List(Of AcadBlockReference) = New List(Of AcadBlockReference)
-        Dim oSpiral As List(Of AcadBlockReference) = New List(Of AcadBlockReference)
-        Dim oMainEnd As List(Of AcadBlockReference) = New List(Of AcadBlockReference)
-        Dim oStirEnd As List(Of AcadBlockReference) = New List(Of AcadBlockReference)
-        Dim oSpiralEnd As List(Of AcadBlockReference) = New List(Of AcadBlockReference)
+        Dim oPiers As List(Of AcadBlockReference) = New List(Of AcadBlockReference)
+        Dim oTies As List(Of AcadBlockReference) = New List(Of AcadBlockReference)
+        Dim oRebars As List(Of AcadBlockReference) = New List(Of AcadBlockReference)
+        Dim oSections As List(Of AcadBlockReference) = New List(Of AcadBlockReference)
+        Dim oBreaks As List(Of AcadBlockReference) = New List(Of AcadBlockReference)
+        Dim oAnchors As List(Of AcadBlockReference) = New List(Of AcadBlockReference)
         Dim oLevels As List(Of Polyline) = New List(Of Polyline)
 
         'Get info
-        GetInfo(oSS, oAcadDrawing, oBoundary, oMain, oStir, oSpiral, oMainEnd, oStirEnd, oSpiralEnd, oLevels, False)
+        GetInfo(oSS, oAcadDrawing, oBoundary, oPiers, oTies, oRebars, oSections, oBreaks, oAnchors, oLevels, False)
 
         If oBoundary Is Nothing Then
             ThisEditor.WriteMessage(LazyStringTable.GetString144())
@@ -392,7 +392,7 @@ Public Class md_Commands
             Exit Sub
         End If
 
-        Dim oDetailing As BeamDetailing = New BeamDetailing(oBoundary, oMain, oStir, oSpiral, oMainEnd, oStirEnd, oSpiralEnd, oLevels, oAcadDrawing)
+        Dim oDetailing As BeamDetailing = New BeamDetailing(oBoundary, oPiers, oTies, oRebars, oSections, oBreaks, oAnchors, oLevels, oAcadDrawing)
         ' The copy shifts right by the window width, which is half the callout's width property: a
         ' window 300 wide moves the copy 300. Nothing is erased on this path.
         oDetailing.CloneAndDraw(New Vector3d(ptCorner.X - ptInsert.X, 0, 0), oAcadDrawing)
