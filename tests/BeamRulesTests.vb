@@ -158,8 +158,8 @@ Public Class BeamRulesTests
         Dim sections As New List(Of BeamSection) From {New BeamSection With {.StartX = 1000.005, .StartPier = pier}}
         SetPrivate(detailing, "BeamSections", sections)
         Dim top As New List(Of Object), bottom As New List(Of Object)
-        CallPrivate(detailing, "CaptureREbarsFromInputSections", Pline(0, 0, 2000, 0, 2000, 500, 1000, 500, 1000, 600, 0, 600), top, bottom)
-        CallPrivate(detailing, "Form1_CaptureREbarsFromInputSections", top, bottom)
+        CallPrivate(detailing, "CaptureRebarsFromOutline", Pline(0, 0, 2000, 0, 2000, 500, 1000, 500, 1000, 600, 0, 600), top, bottom)
+        CallPrivate(detailing, "SetSectionHeights", top, bottom)
         Assert.Equal({600.0, 500}, top.Select(Function(s) CType(s(0), Point3d).Y))
         Assert.Equal({2000.0}, bottom.Select(Function(s) CType(s(1), Point3d).X))
         Assert.Equal({0.0, 1000, 2000}, sections.Select(Function(s) Math.Round(s.StartX, 2)))
