@@ -45,8 +45,8 @@ Public Class BeamRebar
         Detailing = iParent
         IsMatched = True
 
-        Dim cY As Double
-        Dim mStartY As Double
+        Dim topY As Double
+        Dim bottomY As Double
         ' A False return means the polyline's ends could not be classified. The message and
         ' exception below are the only exit in that case.
         If Callbacks.RebarHelpers.DetermineEndTypes(pline, StartPoint, EndPoint, StartHookType, EndHookType, LeftBarChair, RightFlip) Then
@@ -56,21 +56,21 @@ Public Class BeamRebar
             endY = EndPoint.Y
 
             ' BeamRebar Direction
-            Detailing.FindSurfaceY(StartX * 0.5 + endX * 0.5, cY, mStartY)
-            ' Ratio of the bar's distance to cY over its distance to mStartY. A negative ratio
+            Detailing.FindSurfaceY(StartX * 0.5 + endX * 0.5, topY, bottomY)
+            ' Ratio of the bar's distance to topY over its distance to bottomY. A negative ratio
             ' means the bar is not between the two levels, and it falls through to the error
-            ' below. Example: cY=100, StartY=40, mStartY=10 gives 60/30 = 2, so IsAbove is False
+            ' below. Example: topY=100, StartY=40, bottomY=10 gives 60/30 = 2, so IsAbove is False
             ' (2 < 2 fails) and the middle tag applies.
-            Dim abc As Double = (cY - StartY) / (StartY - mStartY)
-            If Not (abc < 0) Then
+            Dim ratio As Double = (topY - StartY) / (StartY - bottomY)
+            If Not (ratio < 0) Then
                 ' IsAbove switches at a ratio of 2, but the tag bands below switch at 1/3 and 3. A
                 ' ratio between 2 and 3 therefore gives a bottom bar with the middle tag.
-                IsAbove = abc < 2
-                If abc <= 0.33333 Then
+                IsAbove = ratio < 2
+                If ratio <= 0.33333 Then
                     calloutTag2 = LazyStringTable.GetString161()
                     Return
                 End If
-                If abc >= 3 Then
+                If ratio >= 3 Then
                     calloutTag2 = LazyStringTable.GetString162()
                     Return
                 End If
@@ -286,17 +286,17 @@ Public Class BeamRebar
 
     Friend Sub FindSupportPoints(ByVal lAnchors As List(Of Point3d), _
                            ByVal lDefinedAnchorObjects As List(Of infoAnchor), _
-                           Optional ByVal Optional_forEnds As System.Nullable(Of Double) = Nothing)
+                           Optional ByVal levelY As System.Nullable(Of Double) = Nothing)
 
         ' By default, support points are matched at the bar's start level.
-        If Not Optional_forEnds.HasValue Then Optional_forEnds = StartY
+        If Not levelY.HasValue Then levelY = StartY
 
         Dim scale As Double
         ' Tolerances scale with units: in metric, a 10 level tolerance and a 100 margin from each
         ' end.
         If Commons.Settings_Imperial Then scale = 1 Else scale = 20
         For Each pt As Point3d In lAnchors
-            If Commons.EqualX(pt.Y, Optional_forEnds.Value, 0.5 * scale) = True Then
+            If Commons.EqualX(pt.Y, levelY.Value, 0.5 * scale) = True Then
                 ' Only points strictly more than 5*scale inside both ends become split positions.
                 If StartX + (5 * scale) < pt.X Then
                     If pt.X < endX - (5 * scale) Then
@@ -310,7 +310,7 @@ Public Class BeamRebar
         '@  same addition for true anchors
         If Not lDefinedAnchorObjects Is Nothing Then
             For Each anch As infoAnchor In lDefinedAnchorObjects
-                If Commons.EqualX(anch.Position.Y, Optional_forEnds.Value, 0.5 * scale) = True Then
+                If Commons.EqualX(anch.Position.Y, levelY.Value, 0.5 * scale) = True Then
                     Dim X As Double = anch.Position.X
                     ' The anchor must lie within half a scale unit of the bar span. The nearer
                     ' end's point is moved onto the anchor.
@@ -409,13 +409,13 @@ Public Class BeamRebar
     End Sub
 
     Friend Sub AddOverlappingRebar(ByVal globalRebar As List(Of infoRebar))
-        Dim newcoll As infoRebar = Nothing
+        Dim rebar As infoRebar = Nothing
         Dim scale As Double
         If Commons.Settings_Imperial Then scale = 1 Else scale = 20
-        For Each newcoll In globalRebar
+        For Each rebar In globalRebar
             ' Only the first overlapping rebar is taken.
-            If Commons.HorzOverlap(StartX, endX, newcoll.StartX, newcoll.endX, scale) AndAlso Commons.HorzOverlap(StartY, endY, newcoll.StartY, newcoll.endY, -scale) Then
-                Rebars.Add(newcoll)
+            If Commons.HorzOverlap(StartX, endX, rebar.StartX, rebar.endX, scale) AndAlso Commons.HorzOverlap(StartY, endY, rebar.StartY, rebar.endY, -scale) Then
+                Rebars.Add(rebar)
                 Exit For
             End If
         Next
@@ -573,8 +573,8 @@ Public Class BeamRebar
     End Sub
 
     Public Sub DraftThis(ByVal mDwg As JTBW_AutoCAD.AcadDrawing)
-        Dim fBlcDWG As JTBW_AutoCAD.AcadBlock
-        fBlcDWG = New JTBW_AutoCAD.AcadBlock(mDwg.CurSpace(OpenMode.ForRead), mDwg)
+        Dim space As JTBW_AutoCAD.AcadBlock
+        space = New JTBW_AutoCAD.AcadBlock(mDwg.CurSpace(OpenMode.ForRead), mDwg)
 
         '@  get direction and parameters
         Dim offSet1 As Double
@@ -600,7 +600,7 @@ Public Class BeamRebar
                     StartPoint.X - offSet2, StartPoint.Y + IIf(IsAbove, -offSet1, offSet1))
 
             Dim anch As BlockReference
-            anch = fBlcDWG.InsertBlock(Commons.ConvertToFullPath(LazyStringTable.GetString173()), _
+            anch = space.InsertBlock(Commons.ConvertToFullPath(LazyStringTable.GetString173()), _
                 New Point3d(StartPoint.X, mDwgPt2dA.Y, 0), md_Commands.CalloutScale, 0, OpenMode.ForRead, False)
             anch.UpgradeOpen()
             anch.Layer = LazyStringTable.GetString127()
@@ -623,7 +623,7 @@ Public Class BeamRebar
             Tag1_PtB2d = New Point2d(Me.EndPoint.X + offSet2, mDwgPt2dA.Y)
 
             Dim anch As BlockReference
-            anch = fBlcDWG.InsertBlock(Commons.ConvertToFullPath(LazyStringTable.GetString173()), _
+            anch = space.InsertBlock(Commons.ConvertToFullPath(LazyStringTable.GetString173()), _
                     New Point3d(EndPoint.X, mDwgPt2dA.Y, 0), md_Commands.CalloutScale, 0, OpenMode.ForRead, False)
             anch.UpgradeOpen()
             anch.Layer = LazyStringTable.GetString127()
@@ -705,17 +705,17 @@ Public Class BeamRebar
         For Each position As Double In SplitPositions
             Tag1_alignmentPt = New Point3d(position, mDwgPt2dA.Y, 0)
 
-            Dim acadDwg As BlockReference = _
-                fBlcDWG.InsertBlock(Commons.ConvertToFullPath(LazyStringTable.GetString175()), _
+            Dim breakBlock As BlockReference = _
+                space.InsertBlock(Commons.ConvertToFullPath(LazyStringTable.GetString175()), _
                     Tag1_alignmentPt, md_Commands.CalloutScale, 0, OpenMode.ForRead, False)
-            acadDwg.UpgradeOpen()
-            acadDwg.Layer = LazyStringTable.GetString127()
+            breakBlock.UpgradeOpen()
+            breakBlock.Layer = LazyStringTable.GetString127()
 
             If IsAbove = True Then
-                Commons.SendCommandMirror(acadDwg, New Point3d(mDwgPt2dA.X, mDwgPt2dA.Y, 0) _
-                           , acadDwg.Position)
+                Commons.SendCommandMirror(breakBlock, New Point3d(mDwgPt2dA.X, mDwgPt2dA.Y, 0) _
+                           , breakBlock.Position)
             End If
-            acadDwg.Color = Autodesk.AutoCAD.Colors.Color.FromColorIndex(Autodesk.AutoCAD.Colors.ColorMethod.ByAci, 7)
+            breakBlock.Color = Autodesk.AutoCAD.Colors.Color.FromColorIndex(Autodesk.AutoCAD.Colors.ColorMethod.ByAci, 7)
         Next
 
         '@  Draft Tag 2 at the ends
@@ -740,11 +740,11 @@ Public Class BeamRebar
                 ' A leader goes straight to the bar when the rebar's midpoint lies within the
                 ' span. Otherwise it goes to the nearer drawn end.
                 If iDist > StartPoint.X And iDist < EndPoint.X Then
-                    newLine = fBlcDWG.AddLine(Tag1_alignmentPt, New Point3d(iDist, mDwgPt2dA.Y, 0))
+                    newLine = space.AddLine(Tag1_alignmentPt, New Point3d(iDist, mDwgPt2dA.Y, 0))
                 ElseIf Math.Abs(iDist - mDwgPt2dA.X) < Math.Abs(iDist - Tag1_PtB2d.X) Then
-                    newLine = fBlcDWG.AddLine(Tag1_alignmentPt, New Point3d(mDwgPt2dA.X, mDwgPt2dA.Y, 0))
+                    newLine = space.AddLine(Tag1_alignmentPt, New Point3d(mDwgPt2dA.X, mDwgPt2dA.Y, 0))
                 Else
-                    newLine = fBlcDWG.AddLine(Tag1_alignmentPt, New Point3d(Tag1_PtB2d.X, Tag1_PtB2d.Y, 0))
+                    newLine = space.AddLine(Tag1_alignmentPt, New Point3d(Tag1_PtB2d.X, Tag1_PtB2d.Y, 0))
                 End If
                 newLine.UpgradeOpen()
                 newLine.Layer = LazyStringTable.GetString127()
@@ -753,31 +753,31 @@ Public Class BeamRebar
         End If
     End Sub
 
-    Private Sub RebarParameters(ByRef thickness As Double, _
+    Private Sub RebarParameters(ByRef barLength As Double, _
                                 ByRef longitudinal As String, _
-                                ByRef cr As String, _
-                                Optional ByRef pr As String = "")
-        Dim callLen_couldVary As Double
+                                ByRef hookText As String, _
+                                Optional ByRef stockFlag As String = "")
+        Dim sectionOffset As Double
         ' Requires at least one rebar, and at least one section when not in a group.
         Dim rr As infoRebar = Me.Rebars(0)
         If Not FlagIsGroup Then
             Dim sec As infoSection = Sections(0)
-            callLen_couldVary = IIf(IsAbove, sec.StartOffset, sec.EndOffset)
+            sectionOffset = IIf(IsAbove, sec.StartOffset, sec.EndOffset)
         Else
-            callLen_couldVary = 0
+            sectionOffset = 0
         End If
 
-        cr = LazyStringTable.GetString44()
+        hookText = LazyStringTable.GetString44()
         longitudinal = rr.BarCount.ToString + LazyStringTable.GetString22() + Me.DiameterText
         ' Starts from the straight distance between the end points, including any Y difference.
-        thickness = StartPoint.DistanceTo(EndPoint)
+        barLength = StartPoint.DistanceTo(EndPoint)
 
         If EndHookType = HookKind.Standard90 OrElse StartHookType = HookKind.Standard90 Then
-            cr = LazyStringTable.GetString178()
+            hookText = LazyStringTable.GetString178()
             If LeftBarChair Then _
-                cr = LazyStringTable.GetString179()
+                hookText = LazyStringTable.GetString179()
         Else
-            cr = LazyStringTable.GetString44()
+            hookText = LazyStringTable.GetString44()
         End If
         Dim StartExtraLength As Double = GetLengthEndsPrev()
         Dim EndExtraLength As Double = GetLengthEndsNext()
@@ -786,43 +786,43 @@ Public Class BeamRebar
         ' extension. Example: a 5000 span with a Standard90 start, a 400 anchor end and an offset
         ' of 30 gives 5000 - 30 + 400 = 5370.
         If StartHookType = HookKind.Standard90 Then
-            thickness -= callLen_couldVary
-            cr += LazyStringTable.GetString180() & Commons.Length2Text(StartExtraLength, False, False, 1)
+            barLength -= sectionOffset
+            hookText += LazyStringTable.GetString180() & Commons.Length2Text(StartExtraLength, False, False, 1)
         ElseIf (StartHookType = HookKind.Anchor) Then
-            thickness += StartExtraLength
+            barLength += StartExtraLength
         ElseIf (StartHookType = HookKind.None) Then
-            thickness -= callLen_couldVary
+            barLength -= sectionOffset
         Else
-            thickness += StartExtraLength
+            barLength += StartExtraLength
         End If
 
         If EndHookType = HookKind.Standard90 Then
-            thickness -= callLen_couldVary
-            cr += LazyStringTable.GetString181() & Commons.Length2Text(EndExtraLength, False, False, 1)
+            barLength -= sectionOffset
+            hookText += LazyStringTable.GetString181() & Commons.Length2Text(EndExtraLength, False, False, 1)
         ElseIf (EndHookType = HookKind.Anchor) Then
-            thickness += EndExtraLength
+            barLength += EndExtraLength
         ElseIf (EndHookType = HookKind.None) Then
-            thickness -= callLen_couldVary
+            barLength -= sectionOffset
         Else
-            thickness += EndExtraLength
+            barLength += EndExtraLength
         End If
 
-        ' This branch is taken when cr still holds its initial value, which the lines above leave
-        ' in place when neither end is Standard90.
-        If cr = LazyStringTable.GetString44() Then
+        ' This branch is taken when hookText still holds its initial value, which the lines above
+        ' leave in place when neither end is Standard90.
+        If hookText = LazyStringTable.GetString44() Then
             If Not FlagIsGroup Then
-                thickness = Math.Round(thickness)
+                barLength = Math.Round(barLength)
             End If
-            longitudinal += LazyStringTable.GetString182() & Commons.Length2Text(thickness, True, True, 1)
+            longitudinal += LazyStringTable.GetString182() & Commons.Length2Text(barLength, True, True, 1)
         Else
-            cr += LazyStringTable.GetString183() & Commons.Length2Text(thickness, False, False, 1)
+            hookText += LazyStringTable.GetString183() & Commons.Length2Text(barLength, False, False, 1)
             longitudinal += LazyStringTable.GetString184()
         End If
 
-        pr = LazyStringTable.GetString44()
-        ' pr flags bars at or over the stock length.
-        If thickness >= Commons.MaxLength Then _
-            pr += LazyStringTable.GetString185()
+        stockFlag = LazyStringTable.GetString44()
+        ' stockFlag flags bars at or over the stock length.
+        If barLength >= Commons.MaxLength Then _
+            stockFlag += LazyStringTable.GetString185()
     End Sub
 
     Public Sub DrawThis(ByVal mDwg As JTBW_AutoCAD.AcadDrawing, ByVal collection As Collection)
@@ -850,16 +850,14 @@ Public Class BeamRebar
 
         '@  Draft Tag1 - single
         Dim barLength As Double
-        Dim Longitudinal As String = LazyStringTable.GetString44()
-        Dim CalloutTag1 As String = LazyStringTable.GetString186()
-        Dim Transverse As String = LazyStringTable.GetString44()
+        Dim hookText As String = LazyStringTable.GetString44()
+        Dim longitudinal As String = LazyStringTable.GetString186()
+        Dim stockFlag As String = LazyStringTable.GetString44()
 
         Dim LocationSec As infoSection = Nothing
         If Not FlagIsGroup Then LocationSec = Sections(0)
 
-        ' The second argument receives the count-and-diameter text and the third the hook text,
-        ' whatever the local names say.
-        RebarParameters(barLength, CalloutTag1, Longitudinal, Transverse)
+        RebarParameters(barLength, longitudinal, hookText, stockFlag)
 
         Dim offsetStart As Double
         If Not FlagIsGroup Then
@@ -907,9 +905,9 @@ Public Class BeamRebar
             Else
                 horizontal = horizontal + (StartY - yoffset_limit)
             End If
-            BeamCallout.NewCallout(CalloutTag1, Transverse, Longitudinal, LazyStringTable.GetString52(), Tag1_PtA2d, Tag1_PtB2d, IsAbove, False, horizontal)
+            BeamCallout.NewCallout(longitudinal, stockFlag, hookText, LazyStringTable.GetString52(), Tag1_PtA2d, Tag1_PtB2d, IsAbove, False, horizontal)
         Else
-            BeamCallout.NewCallout(CalloutTag1, Transverse, Longitudinal, LazyStringTable.GetString52(), Tag1_PtA2d, Tag1_PtB2d, IsAbove, False, Double.NaN)
+            BeamCallout.NewCallout(longitudinal, stockFlag, hookText, LazyStringTable.GetString52(), Tag1_PtA2d, Tag1_PtB2d, IsAbove, False, Double.NaN)
         End If
 
         Dim pt1 As Point2d
