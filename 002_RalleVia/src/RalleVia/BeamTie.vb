@@ -81,7 +81,7 @@ Public Class BeamTie
         Dim YLength As Double = 1.0 'Default Bending Length of a normal bending dimension
         Dim XLength As Double = 1.0 'Default Bending Length of the other normal bending dimension X
         Dim leng As Double
-        Dim ii As Integer
+        Dim keyIndex As Integer
         Dim keystr As String
         Select Case TieInfo.Mark 'Tie Shape
             Case LazyStringTable.GetString34(), LazyStringTable.GetString35()
@@ -112,17 +112,17 @@ Public Class BeamTie
                 TieShapeNAError = True
                 YLength = 0 : XLength = 0
         End Select
-        ii = 0
+        keyIndex = 0
         ' The array order must match AllDimensionKeys, and the index advances even for skipped
         ' entries so the keys stay aligned. Zero or negative lengths are left out. Dim5 and Dim9
         ' to Dim11 are never set here, so they are always skipped.
         For Each leng In New Double() {YLength, Dim1, Dim2, Dim3, Dim4, Dim5, XLength, last90, A180, Dim9, Dim10, Dim11}
             If leng > 0 Then
-                keystr = CyriRa.RebarItem.AllDimensionKeys()(ii)
+                keystr = CyriRa.RebarItem.AllDimensionKeys()(keyIndex)
                 LastDimension = LastDimension & LazyStringTable.GetString42() & keystr & LazyStringTable.GetString43() _
                     & Length2Text(leng, False, False, 1)
             End If
-            ii += 1
+            keyIndex += 1
         Next
 
         Return LastDimension
@@ -135,16 +135,11 @@ Public Class BeamTie
         ' A Mark equal to GetString44 is mapped to the GetString34 shape, so pTieLength finds a
         ' known case.
         If TieInfo.Mark = LazyStringTable.GetString44() Then TieInfo.Mark = LazyStringTable.GetString34()
-        Dim EndX As Double = Me.EndX
-        Dim StartX As Double = Me.StartX
 
         'Default pier
         Dim Y As Double = LeftSection.RightHeight
         Dim Lastdimension As String
         Dim BeyonPier2 As Double, BeyonPier1 As Double
-        Dim Additionaltext As String
-
-        Additionaltext = LazyStringTable.GetString44()
 
         ' This is the default distance of the end ties from the section ends when there is no
         ' pier.
@@ -210,7 +205,7 @@ Public Class BeamTie
         Dim calloutText As String
         Dim DrawStartTie As Boolean
         Dim DrawEndTie As Boolean
-        Dim I As String = IIf(Settings_Imperial, LazyStringTable.GetString45(), LazyStringTable.GetString44())
+        Dim unitMark As String = IIf(Settings_Imperial, LazyStringTable.GetString45(), LazyStringTable.GetString44())
 
 
         If (TieInfo.Group > 0 And TieInfo.Length > 0) Then
@@ -222,14 +217,14 @@ Public Class BeamTie
             ' the whole span, so no right or middle ties follow.
             If (ToX > Me.EndX - BeyonPier2) Then
                 ToX = Me.EndX - BeyonPier2
-                Dim LeftDiaText As String = TieInfo.leftDiameterText + LazyStringTable.GetString46() + TieInfo.Length.ToString + I
+                Dim LeftDiaText As String = TieInfo.leftDiameterText + LazyStringTable.GetString46() + TieInfo.Length.ToString + unitMark
                 Me.pDrawThis(FromX, ToX, TieInfo.Length, TieInfo.LeftDiameter, LeftDiaText, Lastdimension,
                              Horz:=IIf(LeftSection.LeftHeight = 0, True, False))
 
                 BeamCallout.Collected.Last().AtBeamEnd = True
                 Exit Sub
             Else
-                Dim LeftDiaText As String = TieInfo.Group.ToString + LazyStringTable.GetString22() + TieInfo.leftDiameterText + LazyStringTable.GetString46() + TieInfo.Length.ToString + I
+                Dim LeftDiaText As String = TieInfo.Group.ToString + LazyStringTable.GetString22() + TieInfo.leftDiameterText + LazyStringTable.GetString46() + TieInfo.Length.ToString + unitMark
                 Me.pDrawThis(FromX, ToX, TieInfo.Length, TieInfo.LeftDiameter, LeftDiaText, Lastdimension,
                             Horz:=IIf(LeftSection.LeftHeight = 0, True, False))
                 BeamCallout.Collected.Last().AtBeamEnd = True
@@ -256,7 +251,7 @@ Public Class BeamTie
             ' The right group would cross the left group's last tie. It is drawn down to ToX + 2
             ' instead and the method ends, with no middle ties.
             If ToEndItem < ToX Then
-                Dim RightDiaText As String = TieInfo.rightDiameterText + LazyStringTable.GetString46() + TieInfo.Offset.ToString + I
+                Dim RightDiaText As String = TieInfo.rightDiameterText + LazyStringTable.GetString46() + TieInfo.Offset.ToString + unitMark
                 ' The walk stops before passing this value, so the last right tie stays over 2
                 ' units right of ToX.
                 ToEndItem = ToX + 2
@@ -264,7 +259,7 @@ Public Class BeamTie
                 BeamCallout.Collected.Last().AtBeamEnd = True
                 Exit Sub
             Else
-                Dim RightDiaText As String = TieInfo.Index.ToString + LazyStringTable.GetString22() + TieInfo.rightDiameterText + LazyStringTable.GetString46() + TieInfo.Offset.ToString + I
+                Dim RightDiaText As String = TieInfo.Index.ToString + LazyStringTable.GetString22() + TieInfo.rightDiameterText + LazyStringTable.GetString46() + TieInfo.Offset.ToString + unitMark
                 Me.pDrawThis(FromEndItem, ToEndItem, -TieInfo.Offset, TieInfo.RightDiameter.ToString, RightDiaText, Lastdimension, Horz:=IIf(RightSection.RightHeight = 0, True, False))
                 BeamCallout.Collected.Last().AtBeamEnd = True
             End If
@@ -299,7 +294,7 @@ Public Class BeamTie
                 ' one spacing. They start and stop one spacing inside the ends, which already have
                 ' ties.
                 If DrawStartTie OrElse DrawEndTie OrElse (ToX - FromX > TieInfo.Spacing) Then
-                    calloutText = TieInfo.DiameterText + LazyStringTable.GetString46() + TieInfo.Spacing.ToString + I
+                    calloutText = TieInfo.DiameterText + LazyStringTable.GetString46() + TieInfo.Spacing.ToString + unitMark
                     FromX = FromX + TieInfo.Spacing
                     FromEndItem = ToX - TieInfo.Spacing
                     Me.pDrawThis(FromX, FromEndItem, TieInfo.Spacing, TieInfo.Diameter, calloutText, Lastdimension,
@@ -416,7 +411,7 @@ Public Class BeamTie
                     midPt = pts(Math.Max(0, pts.Count \ 2 - 1))
                 End If
                 Dim P2D As New Autodesk.AutoCAD.Geometry.Point2d(midPt.X, midPt.Y)
-                Dim crntcallout As BeamCallout = BeamCallout.NewCallout(callout, CalloutWithText, bendingText, LazyStringTable.GetString52(), P2D,
+                Dim tieCallout As BeamCallout = BeamCallout.NewCallout(callout, CalloutWithText, bendingText, LazyStringTable.GetString52(), P2D,
                                                        P2D, AlternateCallout And Not My.Settings.AllTieCBottom, False, (Y0 - Y1) * 0.3 + BeamCallout.CalloutOffset)
                 AlternateCallout = Not AlternateCallout
                 ' Outer leader points are dropped in up to three pairs. For example, 12 points
@@ -433,7 +428,7 @@ Public Class BeamTie
                         End If
                     End If
                 End If
-                crntcallout.LeaderPoints = pts
+                tieCallout.LeaderPoints = pts
             End If
         End If
 
