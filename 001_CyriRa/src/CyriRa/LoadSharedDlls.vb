@@ -98,10 +98,10 @@ Module AssemblyResolver
                 Try
                     ' Any error opening or reading the list file is swallowed, and the search goes
                     ' on with the fixed locations.
-                    Using stream As New IO.FileStream(foundInTxt, IO.FileMode.Open, IO.FileAccess.Read), steramreader As New IO.StreamReader(stream)
+                    Using stream As New IO.FileStream(foundInTxt, IO.FileMode.Open, IO.FileAccess.Read), reader As New IO.StreamReader(stream)
                         Dim possiblePaths As List(Of String) = New List(Of String)
-                        Do Until steramreader.EndOfStream 'iterate through the list of possible paths and try to find the assembly in some other location listed.
-                            Dim candidatePath As String = steramreader.ReadLine.Trim
+                        Do Until reader.EndOfStream 'iterate through the list of possible paths and try to find the assembly in some other location listed.
+                            Dim candidatePath As String = reader.ReadLine.Trim
                             ' The line is lowercased before the placeholders are replaced, so
                             ' placeholders only match in lower case; the substituted folders keep
                             ' their own casing.

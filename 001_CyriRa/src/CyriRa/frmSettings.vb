@@ -11,7 +11,7 @@ Imports Localization
 Namespace CyriRa
 Public Class frmSettings
 
-    Private mSettingsIChanged As Boolean
+    Private mImperialOnOpen As Boolean
 
     Sub New()
         ' This call is required by the Windows Form Designer.
@@ -29,7 +29,7 @@ Public Class frmSettings
 
         End If
         ' Records the saved unit choice as it was when the form opened.
-        mSettingsIChanged = Settings_Imperial
+        mImperialOnOpen = Settings_Imperial
         RebarSymbolIBox.Text = Settings_RebarSymbolI
         RebarSymbolMBox.Text = Settings_RebarSymbolM
         TableTitleBox.Text = Settings_RebarTableTitle
@@ -59,9 +59,9 @@ Public Class frmSettings
         My.Settings.ShowT0Mark = ShowT0CheckBox.Checked
 
         ' A value of zero or less keeps the previously saved maximum length.
-        Dim tt As Double = Text2Length(MaxLengthBox.Text)
-        If tt > 0 Then
-            My.Settings.MaxLength = tt
+        Dim newMaxLength As Double = Text2Length(MaxLengthBox.Text)
+        If newMaxLength > 0 Then
+            My.Settings.MaxLength = newMaxLength
         End If
 
         Settings_Save()
@@ -82,17 +82,17 @@ Public Class frmSettings
     ''' is restored.
     ''' </summary>
     Private Sub cmdOption_Validated(sender As Object, e As EventArgs) Handles RebarSymbolIBox.Validated, RebarSymbolMBox.Validated
-        Dim txObj As TextBox = DirectCast(sender, TextBox)
+        Dim symbolBox As TextBox = DirectCast(sender, TextBox)
 
         Dim haveChanged As Boolean = False
 
-        With txObj
+        With symbolBox
             .Text = .Text.Trim
             If .Text = StringTable.GetString15() Then
                 MessageBoxShow(StringTable.GetString339())
                 haveChanged = True
                 ' Set default value
-                If txObj Is RebarSymbolIBox Then
+                If symbolBox Is RebarSymbolIBox Then
                     .Text = My.Settings.RebarSymbolI
                 Else
                     .Text = My.Settings.RebarSymbolM
@@ -107,7 +107,7 @@ Public Class frmSettings
             End If
             If haveChanged Then
                 ' Set default value
-                If txObj Is RebarSymbolIBox Then
+                If symbolBox Is RebarSymbolIBox Then
                     .Text = My.Settings.RebarSymbolI
                 Else
                     .Text = My.Settings.RebarSymbolM
@@ -161,35 +161,35 @@ Public Class frmSettings
     Private Sub Unit_Changed(sender As Object, e As EventArgs) Handles ImperialRadio.CheckedChanged, MetricRadio.CheckedChanged, RebarSymbolIBox.TextChanged
         ' Update Rebar Symbols and Text Example
 
-        Dim tmpString As String = RebarSymbolIBox.Text
-        If tmpString = StringTable.GetString15() Then tmpString = StringTable.GetString341()
+        Dim symbol As String = RebarSymbolIBox.Text
+        If symbol = StringTable.GetString15() Then symbol = StringTable.GetString341()
 
         ' check size
 
-        tmpString = tmpString.Substring(0, 1)
+        symbol = symbol.Substring(0, 1)
 
         ' Update Text
-        ExampleLabel.Text = StringTable.GetString342() & RebarCalloutExample(ImperialRadio.Checked, tmpString)
+        ExampleLabel.Text = StringTable.GetString342() & RebarCalloutExample(ImperialRadio.Checked, symbol)
 
 
         ' Convert WT Table Max Length
 
-        Dim tmpVal As Double = Text2Length(MaxLengthBox.Text)
+        Dim lengthValue As Double = Text2Length(MaxLengthBox.Text)
 
         ' This uses the saved unit, not the radio. For example, with the saved unit imperial, 480
         ' becomes 12192 (480 × 25.4).
         If My.Settings.Imperial Then
-            tmpVal *= 25.4
+            lengthValue *= 25.4
         End If
 
         ' The metric branch shows millimetres, and the imperial branch divides by 25.4 to get
         ' inches.
         If sender Is MetricRadio And MetricRadio.Checked Then
-            MaxLengthBox.Text = tmpVal.ToString(StringTable.GetString28())
+            MaxLengthBox.Text = lengthValue.ToString(StringTable.GetString28())
 
         ElseIf sender Is ImperialRadio And ImperialRadio.Checked Then
-            tmpVal /= 25.4
-            MaxLengthBox.Text = LengthToArchitecture(tmpVal, False, False, 12, False, False)
+            lengthValue /= 25.4
+            MaxLengthBox.Text = LengthToArchitecture(lengthValue, False, False, 12, False, False)
 
         End If
     End Sub

@@ -87,49 +87,49 @@ Partial Friend Class BendingSettingsForm
                             Return md_Commands.CompareShapeNames(a, b)
                         End Function)
 
-        Dim SC9, MN9, mark As ToolStripMenuItem
-        MN9 = Nothing
-        mark = Nothing
-        SC9 = Nothing
+        Dim secondPatternMenu, firstPatternMenu, highNumberMenu As ToolStripMenuItem
+        firstPatternMenu = Nothing
+        highNumberMenu = Nothing
+        secondPatternMenu = Nothing
         Dim bendShapeName As String
-        For Each Filename As String In imageFiles
+        For Each imageFile As String In imageFiles
             ' The menu gets a copy, so the file is not kept locked; the copy goes with the form.
-            Dim nm As Image
-            Using picture As Image = Image.FromFile(Filename)
-                nm = New Bitmap(picture)
+            Dim shapeImage As Image
+            Using picture As Image = Image.FromFile(imageFile)
+                shapeImage = New Bitmap(picture)
             End Using
-            AddHandler Disposed, Sub() nm.Dispose()
-            bendShapeName = IO.Path.GetFileNameWithoutExtension(Filename)
+            AddHandler Disposed, Sub() shapeImage.Dispose()
+            bendShapeName = IO.Path.GetFileNameWithoutExtension(imageFile)
 
             ' The first matching pattern wins. Listed names go to the top level and other matches
             ' into a submenu created on first use.
             If bendShapeName Like StringTable.GetString240() Then
                 If (bendShapeName = StringTable.GetString71()) OrElse (bendShapeName = StringTable.GetString75()) OrElse (bendShapeName = StringTable.GetString98()) OrElse (bendShapeName = StringTable.GetString76()) Then
-                    BendingTypeMenu.Items.Add(bendShapeName, nm, AddressOf pmnSelected_Clicked)
+                    BendingTypeMenu.Items.Add(bendShapeName, shapeImage, AddressOf pmnSelected_Clicked)
                 Else
-                    If MN9 Is Nothing Then
-                        MN9 = DirectCast(BendingTypeMenu.Items.Add(StringTable.GetString241()), ToolStripMenuItem)
+                    If firstPatternMenu Is Nothing Then
+                        firstPatternMenu = DirectCast(BendingTypeMenu.Items.Add(StringTable.GetString241()), ToolStripMenuItem)
                     End If
 
-                    MN9.DropDownItems.Add(bendShapeName, nm, AddressOf pmnSelected_Clicked)
+                    firstPatternMenu.DropDownItems.Add(bendShapeName, shapeImage, AddressOf pmnSelected_Clicked)
                 End If
             ElseIf bendShapeName Like StringTable.GetString242() Then
                 If (bendShapeName = StringTable.GetString53()) OrElse (bendShapeName = StringTable.GetString54()) OrElse (bendShapeName = StringTable.GetString55()) OrElse (bendShapeName = StringTable.GetString60()) Then
-                    BendingTypeMenu.Items.Add(bendShapeName, nm, AddressOf pmnSelected_Clicked)
+                    BendingTypeMenu.Items.Add(bendShapeName, shapeImage, AddressOf pmnSelected_Clicked)
                 Else
-                    If SC9 Is Nothing Then
-                        SC9 = DirectCast(BendingTypeMenu.Items.Add(StringTable.GetString243()), ToolStripMenuItem)
+                    If secondPatternMenu Is Nothing Then
+                        secondPatternMenu = DirectCast(BendingTypeMenu.Items.Add(StringTable.GetString243()), ToolStripMenuItem)
                     End If
 
-                    SC9.DropDownItems.Add(bendShapeName, nm, AddressOf pmnSelected_Clicked)
+                    secondPatternMenu.DropDownItems.Add(bendShapeName, shapeImage, AddressOf pmnSelected_Clicked)
                 End If
             ElseIf Val(bendShapeName) > 10 Then
-                If mark Is Nothing Then
-                    mark = DirectCast(BendingTypeMenu.Items.Add(StringTable.GetString244()), ToolStripMenuItem)
+                If highNumberMenu Is Nothing Then
+                    highNumberMenu = DirectCast(BendingTypeMenu.Items.Add(StringTable.GetString244()), ToolStripMenuItem)
                 End If
-                mark.DropDownItems.Add(bendShapeName, nm, AddressOf pmnSelected_Clicked)
+                highNumberMenu.DropDownItems.Add(bendShapeName, shapeImage, AddressOf pmnSelected_Clicked)
             Else
-                BendingTypeMenu.Items.Add(bendShapeName, nm, AddressOf pmnSelected_Clicked)
+                BendingTypeMenu.Items.Add(bendShapeName, shapeImage, AddressOf pmnSelected_Clicked)
             End If
         Next
     End Sub
@@ -229,14 +229,14 @@ Partial Friend Class BendingSettingsForm
 
                 Dim varies As String = StringTable.GetString249()
                 Dim dimValue As Double
-                For Each De As String In RebarItem.AllDimensionKeys()
+                For Each dimKey As String In RebarItem.AllDimensionKeys()
 
-                    dimValue = rebar.Dimension(De)
+                    dimValue = rebar.Dimension(dimKey)
                     Try
-                        combo = DirectCast(Controls(StringTable.GetString238() & De), ComboBox)
+                        combo = DirectCast(Controls(StringTable.GetString238() & dimKey), ComboBox)
                         subUpdateCalloutTextboxes_AgainstFromblock(combo, Commons.Length2Text(dimValue, True, True, 1))
                     Catch ex As Exception
-                        varies = varies & StringTable.GetString250() & De
+                        varies = varies & StringTable.GetString250() & dimKey
                     End Try
                 Next
             Next
