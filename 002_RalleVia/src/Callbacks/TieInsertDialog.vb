@@ -6,7 +6,7 @@ Friend Class TieInsertDialog
   ''' This is shared, so the last tab is kept between dialog openings for the session only. The
   ''' first opening shows the block tab.
   ''' </summary>
-  Private Shared isTabBar As Boolean = False
+  Private Shared isTieTab As Boolean = False
 
   Private Sub DraftButton_Click(sender As System.Object, e As System.EventArgs) Handles DraftButton.Click
     ' Yes picks draft callouts and No picks detail ones, so the caller tells them apart by
@@ -36,8 +36,8 @@ Friend Class TieInsertDialog
   Private Sub InsertButton_Click(sender As System.Object, e As System.EventArgs) Handles InsertButton.Click
     ' The dialog is hidden so the user can pick a point in the drawing.
     Me.Hide()
-    Dim i As New Autodesk.AutoCAD.EditorInput.PromptPointOptions(LazyStringTable.GetString98())
-    Dim pPointRes = JTBW_AutoCAD.Commons1.ThisEditor().GetPoint(i)
+    Dim opts As New Autodesk.AutoCAD.EditorInput.PromptPointOptions(LazyStringTable.GetString98())
+    Dim pPointRes = JTBW_AutoCAD.Commons1.ThisEditor().GetPoint(opts)
     If pPointRes.Status = Autodesk.AutoCAD.EditorInput.PromptStatus.OK Then
       Dim p = pPointRes.Value
       ' The picked point is converted with ToWCS before insertion.
@@ -68,7 +68,7 @@ Friend Class TieInsertDialog
   End Sub
 
   Private Sub TieInsertDialog_Load(sender As System.Object, e As System.EventArgs) Handles Me.Load
-    If isTabBar Then
+    If isTieTab Then
       Me.MainTabs.SelectedTab = Me.TieTab
     Else
       Me.MainTabs.SelectedTab = Me.BlockTab
@@ -78,7 +78,7 @@ Friend Class TieInsertDialog
 
   Private Sub TieInsertDialog_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
     ' Both the tab and the checkbox are stored on every close, including Cancel.
-    isTabBar = (Me.MainTabs.SelectedTab Is Me.TieTab)
+    isTieTab = (Me.MainTabs.SelectedTab Is Me.TieTab)
     My.Settings.AllTieCBottom = Me.AllTieCalloutBottomCheck.Checked
     My.Settings.Save()
   End Sub
