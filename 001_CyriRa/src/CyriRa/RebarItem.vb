@@ -953,8 +953,8 @@ Namespace CyriRa
                     hookLength /= 25.4
                     J = J / 25.4
                 ElseIf Not ismetric And Not My.Settings.Imperial Then
-                    hookLength = CDbl(Commons.ConvertInchToMetric(hookLength, 5))
-                    J = CDbl(Commons.ConvertInchToMetric(J, 5))
+                    hookLength = Commons.ConvertInchToMetric(hookLength, 5)
+                    J = Commons.ConvertInchToMetric(J, 5)
                 End If
             End If
             If A > 0 Then
@@ -994,7 +994,7 @@ Namespace CyriRa
                     If ismetric And My.Settings.Imperial Then
                         hookLength /= 25.4
                     ElseIf Not ismetric And Not My.Settings.Imperial Then
-                        hookLength = CDbl(Commons.ConvertInchToMetric(hookLength, 5))
+                        hookLength = Commons.ConvertInchToMetric(hookLength, 5)
                     End If
                 Catch ex As Exception
                     hookLength = 0
@@ -1034,7 +1034,7 @@ Namespace CyriRa
                     If ismetric And My.Settings.Imperial Then
                         hookLength /= 25.4
                     ElseIf Not ismetric And Not My.Settings.Imperial Then
-                        hookLength = CDbl(Commons.ConvertInchToMetric(hookLength, 5))
+                        hookLength = Commons.ConvertInchToMetric(hookLength, 5)
                     End If
                 Catch ex As Exception
                     hookLength = 0
@@ -1075,7 +1075,7 @@ Namespace CyriRa
                     If ismetric And My.Settings.Imperial Then
                         hookLength /= 25.4
                     ElseIf Not ismetric And Not My.Settings.Imperial Then
-                        hookLength = CDbl(Commons.ConvertInchToMetric(hookLength, 5))
+                        hookLength = Commons.ConvertInchToMetric(hookLength, 5)
                     End If
                 Catch ex As Exception
                     hookLength = 0

@@ -212,7 +212,7 @@ Partial Friend Class BendingSettingsForm
 
         If calloutItems.Count = 0 Then ' hadn't barcallout at all
             isLoaded = True
-            UpdateBendType(CStr(0))
+            UpdateBendType("0")
             ApplyBlocks = True
         Else
             For Each rebar As RebarItem In calloutItems

@@ -722,7 +722,7 @@ Public Class BeamDetailing
             Catch ex As Exception
                 Exit Do
             End Try
-            If Not CType(ent, DBObject).IsErased Then
+            If Not ent.IsErased Then
                 toMove.Add(ent)
             End If
             index += 1
@@ -735,7 +735,7 @@ Public Class BeamDetailing
                 ' Attribute references and sequence ends are skipped because they belong to a
                 ' block reference and move with it.
                 If Not item.GetType = GetType(AttributeReference) AndAlso Not item.GetType = GetType(SequenceEnd) Then
-                    CType(item, DBObject).UpgradeOpen()
+                    item.UpgradeOpen()
                     item.TransformBy(mat)
                 End If
             Catch ex As Exception

@@ -31,7 +31,7 @@ Public Class infoRebar
     Public Sub New(ByVal abref As AcadBlockReference)
 
         Dim eX As Extents3d = abref.BlockReference.GeometricExtents
-        Me.StartX = CDbl(eX.MinPoint.X)
+        Me.StartX = eX.MinPoint.X
         Me.endX = eX.MaxPoint.X
         Me.StartY = eX.MinPoint.Y
         Me.endY = eX.MaxPoint.Y

@@ -14,7 +14,7 @@ Public Class infoSection
 
     Public Sub New(ByVal abref As AcadBlockReference)
         Dim eX As Extents3d = abref.BlockReference.GeometricExtents
-        Me.StartX = CDbl(eX.MinPoint.X)
+        Me.StartX = eX.MinPoint.X
         Me.endX = eX.MaxPoint.X
         Me.StartY = eX.MinPoint.Y
         Me.endY = eX.MaxPoint.Y
