@@ -41,10 +41,10 @@ Public Class infoRebar
             Feet = (Additionaltext.Substring(0, 1).ToUpper = LazyStringTable.GetString27())
         End If
 
-        Dim C As Double
+        Dim spacing As Double
 
-        ' The third parsed value goes into C and is not kept.
-        Call Callbacks.RebarHelpers.ParseRebarText(abref.GetAttString(LazyStringTable.GetString191()), Me.BarCount, Diameter, C, IsMetric)
+        ' The spacing is parsed but not kept.
+        Call Callbacks.RebarHelpers.ParseRebarText(abref.GetAttString(LazyStringTable.GetString191()), Me.BarCount, Diameter, spacing, IsMetric)
         Additionaltext = abref.GetAttString(LazyStringTable.GetString192())
         ' Failures are ignored, and construction goes on with Length as far as it was set.
         Try
